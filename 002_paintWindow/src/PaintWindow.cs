@@ -1,0 +1,4 @@
+namespace paintWindow
+{
+    public delegate void PassDimensionHandler(int Height, int Width);
+}
