@@ -2168,6 +2168,56 @@ Partial Public Class FacebookRestClient
         Return photosGetTags(New String() {PhotoID}, Tags)
     End Function
 
+    'Returns the tags of the specified photos
+    Public Function photosGetTags(ByVal PhotoIDs As String(), ByRef Tags As PhotoTag()) As Integer
+        ClearLastError()        'Clear previous errors
+
+        'Make sure the user is logged in
+        If Not m_LoggedIn Then Return Nothing
+
+        'Create a new collection to hold the parameters to include in the post
+        Dim Params As New NameValueCollection
+        Params.Add("pids", Join(PhotoIDs, ","))
+
+        Dim Response As String = callRemoteMethod("facebook.photos.getTags", Params)
+
+        'If there were errors, ignore the rest of the function
+        If IsFacebookError(Response) Then
+            ParseFacebookError(Response)
+            If m_UseExceptionBasedErrors Then Throw New Exception("A Facebook Error occured in the " & _
+                                                                  m_LastErrorFunction & _
+                                                                  " function. The error code returned was " & _
+                                                                  m_LastErrorNumber & _
+                                                                  "." & vbCrLf & vbCrLf & "From Facebook: " & _
+                                                                  m_LastErrorMessage)
+            Return Nothing
+        End If
+
+        'Load the tags into an array
+        Dim TagCount As Integer
+        ReDim Tags(0)
+
+        'Parse the XML list of tags into the tags array
+        Dim TagBlock As String = GetXMLData(Response, "photo_tag")
+
+        Do Until TagBlock = ""
+            ReDim Preserve Tags(TagCount)
+            Tags(TagCount) = New PhotoTag()
+            Tags(TagCount).PhotoID = GetXMLData(TagBlock, "pid")
+            ' A free tag has no subject, so its text stands for the user.
+            Tags(TagCount).User = GetXMLData(TagBlock, "subject")
+            If Tags(TagCount).User = "" Then
+                Tags(TagCount).User = GetXMLData(TagBlock, "text")
+            End If
+            Tags(TagCount).Position = New Point(Val(GetXMLData(TagBlock, "xcoord")), Val(GetXMLData(TagBlock, "ycoord")))
+
+            TagCount = TagCount + 1
+            TagBlock = GetXMLData(Response, "photo_tag", TagCount)
+        Loop
+
+        Return TagCount
+    End Function
+
 
     'Add a tag to a photograph
     Public Function photosAddTag(ByRef Tag As PhotoTag) As Boolean
