@@ -1,0 +1,32 @@
+using System;
+using System.Drawing;
+using System.Windows.Forms;
+using paintWindow.Connection;
+
+namespace paintWindow.Windows
+{
+    /// <summary>
+    /// The licence-expired notice, with a link to buy the full version.
+    /// </summary>
+    public class Notification : Form
+    {
+        public Notification()
+        {
+            Text = Application.ProductName;
+            FormBorderStyle = FormBorderStyle.FixedToolWindow;
+            StartPosition = FormStartPosition.CenterScreen;
+            TopMost = true;
+            ClientSize = new Size(340, 120);
+            Controls.Add(new Label { Text = "Your licence has expired. Please buy or activate the full version to keep saving your pictures.", Location = new Point(16, 16), Size = new Size(308, 50) });
+            Button buyNow = new Button { Text = "Buy Now", Location = new Point(168, 80) };
+            buyNow.Click += (sender, e) =>
+            {
+                try { System.Diagnostics.Process.Start(ExternalUrls.BuyNow); }
+                catch { }
+            };
+            Button close = new Button { Text = "Close", Location = new Point(252, 80) };
+            close.Click += (sender, e) => Close();
+            Controls.AddRange(new Control[] { buyNow, close });
+        }
+    }
+}
