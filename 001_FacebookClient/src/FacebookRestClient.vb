@@ -152,13 +152,9 @@ Partial Public Class FacebookRestClient
     End Property
 
     'The last error number returned by Facebook, to be used if exception errors were suppressed
-    Public ReadOnly Property LastErrorNumber() As Boolean
+    Public ReadOnly Property LastErrorNumber() As Integer
         Get
-            If m_LastErrorNumber Then
-                Return True
-            End If
-
-            Return False
+            Return m_LastErrorNumber
         End Get
     End Property
 
@@ -572,6 +568,7 @@ Partial Public Class FacebookRestClient
             If Len(TargetString) > 1 Then
                 TargetString = Mid(TargetString, 1, Len(TargetString) - 1)
             End If
+            Params.Add("target_ids", TargetString)
         End If
 
         Dim Response As String = callRemoteMethod("facebook.feed.publishTemplatizedAction", Params)
@@ -1002,7 +999,7 @@ Partial Public Class FacebookRestClient
             MemberCount = MemberCount + 1
         Loop
 
-        Return EventMembers.Length
+        Return MemberCount
     End Function
 
 #End Region
@@ -1565,7 +1562,7 @@ Partial Public Class FacebookRestClient
             MemberCount = MemberCount + 1
         Loop
 
-        Return GroupMembers.Length
+        Return MemberCount
     End Function
 
 #End Region
@@ -3062,7 +3059,7 @@ Partial Public Class FacebookRestClient
                         Case "Female"
                             Profiles(i).LookingForGenders = Profiles(i).LookingForGenders Or Gender.Female
                     End Select
-                    ParsedValue = GetXMLData(ParsedValue, "sex", Counter)
+                    ParsedValue = GetXMLData(TempString, "sex", Counter)
                     Counter = Counter + 1
                 Loop
             End If
@@ -3217,7 +3214,7 @@ Partial Public Class FacebookRestClient
                     TemporarySchool.Name = GetXMLData(ParsedValue, "name")
                     TemporarySchool.GraduationYear = GetXMLData(ParsedValue, "year")
 
-                    ParsedValue2 = GetXMLData(TempString, "concentrations")
+                    ParsedValue2 = GetXMLData(ParsedValue, "concentrations")
                     ParsedConcentration = GetXMLData(ParsedValue2, "concentration")
                     ConcentrationIndex = 0
 
@@ -3404,7 +3401,7 @@ Partial Public Class FacebookRestClient
             TempString = GetXMLData(GroupXML(i), "venue")
             Groups(i).Venue = New LocationInfo
             If TempString <> "" Then
-                Groups(i).Venue.Street = GetXMLData(GroupXML(i), "city")
+                Groups(i).Venue.Street = GetXMLData(GroupXML(i), "street")
                 Groups(i).Venue.City = GetXMLData(GroupXML(i), "city")
                 Groups(i).Venue.State = GetXMLData(GroupXML(i), "state")
                 Groups(i).Venue.Country = GetXMLData(GroupXML(i), "country")
