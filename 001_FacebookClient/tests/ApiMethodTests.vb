@@ -86,7 +86,7 @@ Public Class ApiMethodTests
         Assert.Equal("Chess evening", Events(0).Name)
         Assert.Equal(2, Client.eventsGet(New String() {"3002", "3004"}, Events))
         Assert.Equal(1, Client.eventsGet(New Date(2008, 6, 1), New Date(2008, 6, 30), Events))
-        Dim One As FB.FacebookEvent
+        Dim One As FB.FacebookEvent = Nothing
         Assert.True(Client.eventsGet("3001", One))
         Assert.Equal("Launch party", One.Name)
         Assert.Equal("Palo Alto", One.Venue.City)
@@ -140,7 +140,7 @@ Public Class ApiMethodTests
         Assert.Equal(1, Client.groupsGet("1004", Groups))
         Assert.Equal("Chess Club", Groups(0).Name)
         Assert.Equal(2, Client.groupsGet(New String() {"4002", "4003"}, Groups))
-        Dim One As FB.FacebookGroup
+        Dim One As FB.FacebookGroup = Nothing
         Assert.True(Client.groupsGet("4001", One))
         Assert.Equal("REST API Developers", One.Name)
     End Sub
@@ -160,7 +160,7 @@ Public Class ApiMethodTests
 
     <Fact>
     Public Sub NotificationsGet()
-        Dim Stats As FB.Statistics
+        Dim Stats As FB.Statistics = Nothing
         Assert.True(Client.notificationsGet(Stats))
         Assert.Equal(2, Stats.UnreadMessages)
         Assert.Equal(1, Stats.UnreadPokes)
@@ -199,7 +199,7 @@ Public Class ApiMethodTests
 
     <Fact>
     Public Sub PhotosCreateAlbum()
-        Dim Album As FB.PhotoAlbum
+        Dim Album As FB.PhotoAlbum = Nothing
         Assert.True(Client.photosCreateAlbum("Summer", "Brighton", "Beach days", Album))
         Assert.Equal({"Summer", "Brighton", "Beach days"}, {Album.Name, Album.Location, Album.Description})
         Dim Albums() As FB.PhotoAlbum = Nothing
@@ -245,7 +245,7 @@ Public Class ApiMethodTests
 
     <Fact>
     Public Sub PhotosUpload()
-        Dim Info As FB.Photo
+        Dim Info As FB.Photo = Nothing
         Using Picture As New Bitmap(1208, 906)
             Assert.True(Client.photosUpload("2002", "Sunset", Picture, Info))
         End Using
@@ -303,7 +303,7 @@ Public Class ApiMethodTests
 
     <Fact>
     Public Sub UsersSetStatusThenClear()
-        Dim Alice As FB.FacebookProfile
+        Dim Alice As FB.FacebookProfile = Nothing
         Assert.True(Client.usersSetStatus("is testing the stand-in", True))
         Client.usersGetInfo("1001", Alice)
         Assert.Equal("is testing the stand-in", Alice.CurrentStatus.Status)
