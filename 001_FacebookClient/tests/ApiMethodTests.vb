@@ -304,9 +304,9 @@ Public Class ApiMethodTests
     <Fact>
     Public Sub UsersSetStatusThenClear()
         Dim Alice As FB.FacebookProfile = Nothing
-        Assert.True(Client.usersSetStatus("is testing the stand-in", True))
+        Assert.True(Client.usersSetStatus("is 100% sure + testing", True))
         Client.usersGetInfo("1001", Alice)
-        Assert.Equal("is testing the stand-in", Alice.CurrentStatus.Status)
+        Assert.Equal("is 100% sure + testing", Alice.CurrentStatus.Status)
         Assert.True(Client.usersSetStatus(True))
         Client.usersGetInfo("1001", Alice)
         Assert.Equal("", Alice.CurrentStatus.Status)

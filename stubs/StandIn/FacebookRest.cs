@@ -8,7 +8,6 @@
 // into a session for the graph's "login_uid". Answers are the XML the library reads, with empty
 // elements written <x></x>: the library's GetXMLData finds nothing of a name written <x/> anywhere.
 using System.Globalization;
-using System.Net;
 using System.Security.Cryptography;
 using System.Text;
 using System.Text.Json.Nodes;
@@ -131,7 +130,8 @@ sealed class FacebookRest
         }
     }
 
-    // The parameters, urlencoded as callRemoteMethod posts them, or multipart as photosUpload does.
+    // The parameters, as callRemoteMethod posts them (key=value joined by "&", values not encoded,
+    // so taken as sent), or multipart as photosUpload posts them.
     static Call Parse(HttpRequest request)
     {
         var call = new Call();
@@ -157,8 +157,7 @@ sealed class FacebookRest
             foreach (var pair in Encoding.ASCII.GetString(request.Body).Split('&', StringSplitOptions.RemoveEmptyEntries))
             {
                 var i = pair.IndexOf('=');
-                call.Args.Add(i < 0 ? new(WebUtility.UrlDecode(pair), "")
-                                    : new(WebUtility.UrlDecode(pair[..i]), WebUtility.UrlDecode(pair[(i + 1)..])));
+                call.Args.Add(i < 0 ? new(pair, "") : new(pair[..i], pair[(i + 1)..]));
             }
         }
         foreach (var a in call.Args) call.P[a.Key] = a.Value;

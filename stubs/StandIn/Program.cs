@@ -8,6 +8,7 @@
 //                     (FacebookRest.cs, over the social graph in stubs/facebook-graph.json)
 //   standin.invalid   the stand-in itself: GET /requests gives the number of REST requests so far,
 //                     so that tests can see that a call sent nothing
+// A new host needs its case there and its name in the certificate that stubs/standin.sh makes.
 // Usage: dotnet StandIn.dll <graph.json> <cert.pem> <key.pem> <port-file>
 // It listens on 127.0.0.1 at a free port, writes that port to <port-file> and runs until killed.
 using System.Net;
