@@ -4,7 +4,7 @@
 set -euo pipefail
 cd "$(dirname "$0")/../.."
 for project in 001_FacebookClient/example/Example.vbproj stubs/StandIn/StandIn.csproj; do
-    dotnet build -v q -nologo "-clp:ErrorsOnly;NoSummary" "$project"
+    dotnet build -v q -nologo "$project"
 done
 source stubs/standin.sh
 mono 001_FacebookClient/example/bin/Debug/net48/Example.exe $(python3 -c 'import json
