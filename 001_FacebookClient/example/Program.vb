@@ -1,5 +1,3 @@
-Imports FacebookClient
-
 ' The caller's part of a desktop application that uses FacebookRestClient: with the application's
 ' key and secret it signs in, prints the user's name and friends, and sets the user's status.
 ' Usage: Example.exe API_KEY SECRET (run.sh beside this file runs it against the stand-in).

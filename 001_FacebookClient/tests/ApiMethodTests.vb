@@ -1,7 +1,3 @@
-Imports System.Drawing
-Imports System.Net
-Imports FB = FacebookClient.FacebookRestClient
-
 ''' <summary>
 ''' One test for each job of FacebookRestClient, called as a caller calls it, against the stand-in
 ''' for Facebook's REST server. The expected values come from stubs/facebook-graph.json, where the

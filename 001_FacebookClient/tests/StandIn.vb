@@ -1,5 +1,3 @@
-Imports System.Net
-
 ' The tests share one stand-in and its graph, some of them write to it, and one counts its requests.
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
