@@ -316,7 +316,7 @@ namespace paintWindow
             try
             {
                 // Any item click toggles the text box. When it is visible, drawText runs first and
-                // then the box is hidden.
+                // then the box is hidden; showing it chooses the text tool.
                 if (textBox1.Visible)
                 {
                     drawText();
@@ -325,6 +325,7 @@ namespace paintWindow
                 else
                 {
                     textBox1.Visible = true;
+                    currItem = Item.Text;
                 }
             }
             catch
@@ -806,9 +807,9 @@ namespace paintWindow
         {
             try
             {
-                for (int y = rect.Top; y <= rect.Bottom; y++)// down in y axis
+                for (int y = rect.Top; y < rect.Bottom; y++)// down in y axis
                 {
-                    for (int x = rect.Left; x <= rect.Right; x++)// right in x axis
+                    for (int x = rect.Left; x < rect.Right; x++)// right in x axis
                     {
                         Color pixel1 = bm.GetPixel(x, y);
                         // Only pixels where red is strictly greater than both other channels are
@@ -1097,6 +1098,7 @@ namespace paintWindow
                 // starts again from the committed image instead of stacking on the last preview.
                 processedImg.DrawImage(pImg, new Rectangle(0, 0, bmpDestination.Width, bmpDestination.Height),
                                             0, 0, bmpDestination.Width, bmpDestination.Height, GraphicsUnit.Pixel, imageAttr);
+                modifiedImage = bmpDestination;
                 pictureBox1.Image = bmpDestination;
 
             }

@@ -26,8 +26,10 @@ namespace paintWindow
         private Size OriginalImageSize;
         // zoomFactor: the pixels one zoom step adds to or takes from the picture box's sides.
         private int zoomFactor = 50, secondsCounter, x, y;
-        // Text is the editor's only drawing tool.
-        private Item currItem = Item.Text;
+        private Item currItem;
+        // The rectangle dragged on the picture: dragStart and dragBox in pictureBox1's points, selection in the bitmap's pixels.
+        private Point dragStart;
+        private Rectangle dragBox, selection;
         private Color paintColor;
         private string Chatterbox, _bitmapPath;
         private double ss1;
@@ -188,6 +190,10 @@ namespace paintWindow
 
             // The picture, with the text box that the text tool moves over it.
             pictureBox1 = new PictureBox { Location = new Point(1, 1), Size = new Size(618, 388), SizeMode = PictureBoxSizeMode.Zoom };
+            pictureBox1.MouseDown += pictureBox1_MouseDown;
+            pictureBox1.MouseMove += pictureBox1_MouseMove;
+            pictureBox1.MouseUp += pictureBox1_MouseUp;
+            pictureBox1.Paint += pictureBox1_Paint;
             textBox1 = new TextBox { Multiline = true, Visible = false, Location = new Point(20, 20), Size = new Size(200, 60) };
             textBox1.TextChanged += textBox1_TextChanged;
             panelpicturebox = new Panel { Dock = DockStyle.Fill, AutoScroll = true, BackColor = SystemColors.ControlDark };
@@ -271,6 +277,7 @@ namespace paintWindow
             ColorBalApply.Click += ColorBalApply_Click;
             cropPanel = new Panel { Visible = false, AutoSize = true };
             cropPanel.Controls.Add(Crop = new Button { Text = "Crop", Enabled = false });
+            Crop.Click += Crop_Click;
 
             Label L(string text) => new Label { Text = text, AutoSize = true };
             FlowLayoutPanel Row(params Control[] cs)

@@ -240,7 +240,96 @@ namespace paintWindow
 
         #region Misc Events
 
-        private void pictureBox1_Paint(object sender, PaintEventArgs e) { }
+        // Text, crop and red eye share the mouse on the picture: a click places the text, and a
+        // drag selects a rectangle while Makeselection (crop) or isredEye is on.
+        private void pictureBox1_MouseDown(object sender, MouseEventArgs e)
+        {
+            try
+            {
+                dragStart = e.Location;
+                Point p = ToBitmapPixel(e.Location);
+                x = p.X;
+                y = p.Y;
+            }
+            catch { }
+        }
+
+        private void pictureBox1_MouseMove(object sender, MouseEventArgs e)
+        {
+            try
+            {
+                if (e.Button == MouseButtons.Left && (Makeselection || isredEye))
+                {
+                    dragBox = Rectangle.FromLTRB(Math.Min(dragStart.X, e.X), Math.Min(dragStart.Y, e.Y), Math.Max(dragStart.X, e.X), Math.Max(dragStart.Y, e.Y));
+                    pictureBox1.Invalidate();
+                }
+            }
+            catch { }
+        }
+
+        private void pictureBox1_MouseUp(object sender, MouseEventArgs e)
+        {
+            try
+            {
+                if (Makeselection || isredEye)
+                {
+                    // The selection holds both end pixels and is clipped to the bitmap.
+                    Point p = ToBitmapPixel(dragStart), q = ToBitmapPixel(e.Location);
+                    selection = Rectangle.Intersect(new Rectangle(Point.Empty, newImage.Size),
+                        Rectangle.FromLTRB(Math.Min(p.X, q.X), Math.Min(p.Y, q.Y), Math.Max(p.X, q.X) + 1, Math.Max(p.Y, q.Y) + 1));
+                    if (isredEye)
+                    {
+                        RemoveRedEye(newImage, selection);
+                        dragBox = Rectangle.Empty;
+                        pictureBox1.Image = newImage;
+                        pictureBox1.Invalidate();
+                    }
+                }
+            }
+            catch { }
+        }
+
+        // Cuts newImage to the rectangle dragged on the picture (crop's button, which toolStripButton25 enables).
+        private void Crop_Click(object sender, EventArgs e)
+        {
+            try
+            {
+                Bitmap cropped = newImage.Clone(selection, newImage.PixelFormat);
+                undoList.Push(pictureBox1.Image);
+                newImage = cropped;
+                pictureBox1.Image = newImage;
+                selection = dragBox = Rectangle.Empty;
+            }
+            catch { }
+        }
+
+        // Maps a point on pictureBox1 to the pixel of its image shown there, for each SizeMode.
+        private Point ToBitmapPixel(Point p)
+        {
+            Size box = pictureBox1.ClientSize, image = pictureBox1.Image.Size;
+            switch (pictureBox1.SizeMode)
+            {
+                case PictureBoxSizeMode.StretchImage:
+                    return new Point(p.X * image.Width / box.Width, p.Y * image.Height / box.Height);
+                case PictureBoxSizeMode.Zoom:
+                    // The image is scaled to fit and centred, leaving bands on two sides.
+                    float scale = Math.Min((float)box.Width / image.Width, (float)box.Height / image.Height);
+                    return new Point((int)Math.Floor((p.X - (box.Width - image.Width * scale) / 2) / scale),
+                        (int)Math.Floor((p.Y - (box.Height - image.Height * scale) / 2) / scale));
+                default:
+                    return p;
+            }
+        }
+
+        private void pictureBox1_Paint(object sender, PaintEventArgs e)
+        {
+            try
+            {
+                if (dragBox.Width > 0 && dragBox.Height > 0) ControlPaint.DrawFocusRectangle(e.Graphics, dragBox);
+            }
+            catch { }
+        }
+
         private void closeButton_Click(object sender, EventArgs e) { }
         private void toolStrip1_ItemClicked(object sender, ToolStripItemClickedEventArgs e) { }
         private void RedEyeRemove_Click(object sender, EventArgs e) { isredEye = false; }

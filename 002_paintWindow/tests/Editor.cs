@@ -64,6 +64,16 @@ public sealed class Editor : IDisposable
         Application.DoEvents();
     }
 
+    /// <summary>Presses the left button on a control at one point, moves to another and releases it there; from == to is a click.</summary>
+    public void Drag(string name, Point from, Point to)
+    {
+        Control control = Get<Control>(name);
+        foreach (var step in new[] { Tuple.Create("OnMouseDown", from), Tuple.Create("OnMouseMove", to), Tuple.Create("OnMouseUp", to) })
+            typeof(Control).GetMethod(step.Item1, BindingFlags.Instance | BindingFlags.NonPublic)
+                .Invoke(control, new object[] { new MouseEventArgs(MouseButtons.Left, 1, step.Item2.X, step.Item2.Y, 0) });
+        Application.DoEvents();
+    }
+
     public Bitmap Picture { get { return (Bitmap)Get<PictureBox>("pictureBox1").Image; } }
 
     /// <summary>Writes a picture of the given size, with a red left half and a blue right half, and opens it.</summary>

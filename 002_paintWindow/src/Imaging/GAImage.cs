@@ -20,7 +20,7 @@ namespace paintWindow
     public class ImageProcess { }
 
     /// <summary>
-    /// The drawing tool in use; Text (the default) draws the text box's text on the picture.
+    /// The drawing tool in use: None until the text tool is chosen; Text draws the text box's text on the picture.
     /// </summary>
-    public enum Item { Text }
+    public enum Item { None, Text }
 }
