@@ -792,8 +792,10 @@ namespace paintWindow
         {
             try
             {
-                Image img = pictureBox1.Image;
+                // A copy is flipped: libgdiplus ignores a flip of a bitmap it has drawn.
+                Image img = (Image)pictureBox1.Image.Clone();
                 img.RotateFlip(RotateFlipType.RotateNoneFlipX);
+                if (pictureBox1.Image == newImage) newImage = (Bitmap)img;
                 pictureBox1.Image = img;
             }
             catch
@@ -804,8 +806,10 @@ namespace paintWindow
         {
             try
             {
-                Image img = pictureBox1.Image;
+                // A copy is flipped: libgdiplus ignores a flip of a bitmap it has drawn.
+                Image img = (Image)pictureBox1.Image.Clone();
                 img.RotateFlip(RotateFlipType.Rotate180FlipX);
+                if (pictureBox1.Image == newImage) newImage = (Bitmap)img;
                 pictureBox1.Image = img;
             }
             catch
@@ -902,8 +906,10 @@ namespace paintWindow
         {
             try
             {
-                Image img = pictureBox1.Image;
+                // A copy is flipped: libgdiplus ignores a flip of a bitmap it has drawn.
+                Image img = (Image)pictureBox1.Image.Clone();
                 img.RotateFlip(RotateFlipType.RotateNoneFlipX);
+                if (pictureBox1.Image == newImage) newImage = (Bitmap)img;
                 pictureBox1.Image = img;
 
             }
@@ -915,8 +921,10 @@ namespace paintWindow
         {
             try
             {
-                Image img = pictureBox1.Image;
+                // A copy is flipped: libgdiplus ignores a flip of a bitmap it has drawn.
+                Image img = (Image)pictureBox1.Image.Clone();
                 img.RotateFlip(RotateFlipType.Rotate180FlipX);
+                if (pictureBox1.Image == newImage) newImage = (Bitmap)img;
                 pictureBox1.Image = img;
             }
             catch

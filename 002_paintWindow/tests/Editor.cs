@@ -123,7 +123,8 @@ public sealed class Editor : IDisposable
                 (open ?? buttons.First(b => b.Text == "Save")).PerformClick();
                 continue;
             }
-            var ok = buttons.FirstOrDefault(b => b.DialogResult == DialogResult.OK);
+            // Other dialogs (the print dialog among them) get their OK or accept button.
+            var ok = buttons.FirstOrDefault(b => b.DialogResult == DialogResult.OK) ?? dialog.AcceptButton as Button;
             if (ok != null) ok.PerformClick();
         }
     }
