@@ -71,7 +71,7 @@ namespace paintWindow
                 }
                 else
                 {
-                    System.Diagnostics.Process.Start(ExternalUrls.BuyNow);
+                    Desktop.Open(ExternalUrls.BuyNow);
                 }
             }
             catch

@@ -471,7 +471,7 @@ namespace paintWindow
                 if (!Internet_WebRequest.CheckInternet())
                     MessageBox.Show(this, "Please Check your internet connection and try again.", "Lansatia Image Editor", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
                 else
-                    System.Diagnostics.Process.Start(ExternalUrls.Support);
+                    ApplicationRequirement.Desktop.Open(ExternalUrls.Support);
             }
             catch { }
         }
@@ -481,7 +481,7 @@ namespace paintWindow
         {
             try
             {
-                System.Diagnostics.Process.Start(ExternalUrls.LiveChatURL);
+                ApplicationRequirement.Desktop.Open(ExternalUrls.LiveChatURL);
             }
             catch { }
         }

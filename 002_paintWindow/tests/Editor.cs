@@ -111,7 +111,8 @@ public sealed class Editor : IDisposable
             {
                 Messages.Add(dialog.Controls.Count > 0 ? string.Join(" ", typeof(Form).Assembly.GetType("System.Windows.Forms.MessageBox+MessageBoxForm")
                     .GetField("msgbox_text", BindingFlags.Instance | BindingFlags.NonPublic).GetValue(dialog)) : dialog.Text);
-                var answer = buttons.FirstOrDefault(b => b.DialogResult == Answer) ?? buttons.FirstOrDefault(b => b.DialogResult == DialogResult.OK);
+                // Mono's message box buttons carry their answer in their text, not in DialogResult.
+                var answer = buttons.FirstOrDefault(b => b.Text == Answer.ToString()) ?? buttons.FirstOrDefault(b => b.Text == "OK");
                 if (answer != null) answer.PerformClick();
                 else dialog.DialogResult = DialogResult.OK;
                 continue;

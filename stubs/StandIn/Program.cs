@@ -6,10 +6,13 @@
 // each, are in the switch in Handler:
 //   api.facebook.com  Facebook's old REST server, POST /restserver.php, used by 001_FacebookClient
 //                     (FacebookRest.cs, over the social graph in stubs/facebook-graph.json)
+//   www.editorvendor.example, editorvendor.example, www.google.com
+//                     the image editor's vendor and its online check (Vendor.cs), used by
+//                     002_paintWindow; the update service names <editor-version>
 //   standin.invalid   the stand-in itself: GET /requests gives the number of REST requests so far,
 //                     so that tests can see that a call sent nothing
 // A new host needs its case there and its name in the certificate that stubs/standin.sh makes.
-// Usage: dotnet StandIn.dll <graph.json> <cert.pem> <key.pem> <port-file>
+// Usage: dotnet StandIn.dll <graph.json> <cert.pem> <key.pem> <port-file> <editor-version>
 // It listens on 127.0.0.1 at a free port, writes that port to <port-file> and runs until killed.
 using System.Net;
 using System.Net.Security;
@@ -19,11 +22,13 @@ using System.Security.Cryptography.X509Certificates;
 static class Program
 {
     static FacebookRest facebook = null!;
+    static Vendor vendor = null!;
     static X509Certificate2 certificate = null!;
 
     static async Task Main(string[] args)
     {
         facebook = new FacebookRest(args[0]);
+        vendor = new Vendor(args[4]);
         certificate = X509Certificate2.CreateFromPemFile(args[1], args[2]);
         var listener = new TcpListener(IPAddress.Loopback, 0);
         listener.Start();
@@ -74,6 +79,7 @@ static class Program
     static Func<HttpRequest, HttpResponse>? Handler(string host) => host switch
     {
         "api.facebook.com" => facebook.Handle,
+        "www.editorvendor.example" or "editorvendor.example" or "www.google.com" => vendor.Handle,
         "standin.invalid" => request => request.Path == "/requests"
             ? HttpResponse.Text(200, facebook.Requests.ToString())
             : HttpResponse.Text(404, "no such page"),

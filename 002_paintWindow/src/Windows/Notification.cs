@@ -21,7 +21,7 @@ namespace paintWindow.Windows
             Button buyNow = new Button { Text = "Buy Now", Location = new Point(168, 80) };
             buyNow.Click += (sender, e) =>
             {
-                try { System.Diagnostics.Process.Start(ExternalUrls.BuyNow); }
+                try { ApplicationRequirement.Desktop.Open(ExternalUrls.BuyNow); }
                 catch { }
             };
             Button close = new Button { Text = "Close", Location = new Point(252, 80) };

@@ -98,18 +98,18 @@ namespace paintWindow.Windows
 
                 string source = AppDomain.CurrentDomain.BaseDirectory + "ixlania.sqlite";
 
-                string destination = System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData) + "\\Lansatia Software Inc\\Lansatia_ImageEditor\\Backup";
+                string destination = System.IO.Path.Combine(System.Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Lansatia Software Inc", "Lansatia_ImageEditor", "Backup");
                 if (System.IO.Directory.Exists(destination))
                 {
-                    System.IO.File.Copy(source, destination + "\\ixlania.sqlite", true);
+                    System.IO.File.Copy(source, System.IO.Path.Combine(destination, "ixlania.sqlite"), true);
                 }
                 else
                 {
                     System.IO.Directory.CreateDirectory(destination);
-                    System.IO.File.Copy(source, destination + "\\ixlania.sqlite", true);
+                    System.IO.File.Copy(source, System.IO.Path.Combine(destination, "ixlania.sqlite"), true);
                 }
                 MessageBox.Show("You must be restart your application to install updates.", "LansaTia Image Editor", MessageBoxButtons.OK, MessageBoxIcon.Information);
-                Process.Start(AppDomain.CurrentDomain.BaseDirectory + FileName);
+                ApplicationRequirement.Desktop.Open(AppDomain.CurrentDomain.BaseDirectory + FileName);
                 Process[] pname = Process.GetProcessesByName("Painting.vshost.exe");
                 foreach (Process p in pname)
                 {
