@@ -19,6 +19,7 @@ using Xunit;
 public sealed class Editor : IDisposable
 {
     public static readonly string Temp = Path.Combine(Path.GetTempPath(), "paintWindow-tests-" + Guid.NewGuid().ToString("N"));
+    private static readonly string NoPictures = Directory.CreateDirectory(Path.Combine(Temp, "dialogs")).FullName;
 
     static Editor()
     {
@@ -58,6 +59,9 @@ public sealed class Editor : IDisposable
 
     public void Click(string name)
     {
+        // Mono's file dialogs make thumbnails of the pictures in the folder of their file name, on a
+        // thread that deadlocks with an early answer; they start in a folder without pictures.
+        Get<FileDialog>("o").FileName = Get<FileDialog>("sDlg").FileName = Path.Combine(NoPictures, "picture");
         object control = Get<object>(name);
         if (control is ToolStripItem) ((ToolStripItem)control).PerformClick();
         else ((Button)control).PerformClick();
