@@ -3046,7 +3046,7 @@ Partial Public Class FacebookRestClient
             TempString = GetXMLData(Profilexml(i), "meeting_sex")
 
             If TempString <> "" Then
-                Dim Counter As Integer
+                Dim Counter As Integer = 0
                 Dim ParsedValue As String
 
                 ParsedValue = GetXMLData(TempString, "sex")
@@ -3175,7 +3175,7 @@ Partial Public Class FacebookRestClient
             Dim MeetingFor As String
             MeetingFor = GetXMLData(Profilexml(i), "meeting_for")
             If MeetingFor <> "" Then
-                Dim Counter As Integer
+                Dim Counter As Integer = 0
                 Dim ParsedValue As String
 
                 ParsedValue = GetXMLData(MeetingFor, "seeking")

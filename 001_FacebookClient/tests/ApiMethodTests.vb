@@ -264,8 +264,9 @@ Public Class ApiMethodTests
     <Fact>
     Public Sub UsersGetInfoReadsEachProfile()
         Dim Profiles() As FB.FacebookProfile = Nothing
-        Assert.Equal(2, Client.usersGetInfo({"1001", "1002"}, Profiles))
-        Dim Alice = Profiles(0)
+        ' Alice comes after Bob, whose meeting_sex and meeting_for hold fewer entries.
+        Assert.Equal(2, Client.usersGetInfo({"1002", "1001"}, Profiles))
+        Dim Alice = Profiles(1)
         Assert.Equal("Alice Archer", Alice.Firstname & " " & Alice.Lastname)
         Assert.Equal(FB.Gender.Female, Alice.Gender)
         Assert.Equal(FB.Gender.Male Or FB.Gender.Female, Alice.LookingForGenders)
@@ -278,7 +279,7 @@ Public Class ApiMethodTests
         Assert.Equal("Leeds Grammar School", Alice.HighSchool1.Name)
         Assert.True(Alice.IsApplicationUser)
         Assert.Equal(17, Alice.WallCount)
-        Assert.Equal("is baking", Profiles(1).CurrentStatus.Status)
+        Assert.Equal("is baking", Profiles(0).CurrentStatus.Status)
     End Sub
 
     <Fact>
