@@ -2896,9 +2896,10 @@ Partial Public Class FacebookRestClient
             For i = 0 To SkipCount - 1
                 ' Each pass moves just past one more closing tag. With "<uid>1</uid><uid>2</uid>"
                 ' and SkipCount 1, the closing tag is found at 7 and the start becomes 7 + 6 = 13.
-                ' The rest then reads "<uid>2</uid>", so "2" is returned.
+                ' The rest then reads "<uid>2</uid>", so "2" is returned. With no closing tag left,
+                ' InStr gives 0 and the start becomes the length of the tag: past the last element.
                 NewXMLStart = InStr(NewXMLStart, MyString, LookForElement) + Len(LookForElement)
-                If NewXMLStart = 0 Then Return ""
+                If NewXMLStart = Len(LookForElement) Then Return ""
             Next i
             MyString = Mid(MyString, NewXMLStart)
         Catch ex As Exception

@@ -27,6 +27,12 @@ Public Class BranchTests
     End Sub
 
     <Fact>
+    Public Sub GetXMLDataPastTheLastElementIsEmpty()
+        Dim Client As New FacebookRestClient(StandIn.ApiKey, StandIn.Secret)
+        Assert.Equal("", Client.GetXMLData("<uid>1</uid><uid>2</uid>", "uid", 3))
+    End Sub
+
+    <Fact>
     Public Sub WrongSecretFailsTheSignature()
         Dim Client As New FacebookRestClient(StandIn.ApiKey, "not the secret") With {.UseStructuredExceptions = False}
         Assert.Equal("", Client.authCreateToken())
