@@ -1620,6 +1620,13 @@ Partial Public Class FacebookRestClient
             Statistics.LastPokeTime = DecodeFacebookTimestamp(PokeTime)
         End If
 
+        'Parse the share information
+        Dim Shares As String = GetXMLData(Response, "shares")
+        If Shares <> "" Then
+            Statistics.UnreadShares = GetXMLData(Shares, "unread")
+            Statistics.LastShareTime = DecodeFacebookTimestamp(GetXMLData(Shares, "most_recent"))
+        End If
+
         'Parse the friend request information
         Count = 0
         Temp = GetXMLData(Response, "friend_requests")

@@ -160,6 +160,7 @@ Public Class ApiMethodTests
         Assert.True(Client.notificationsGet(Stats))
         Assert.Equal(2, Stats.UnreadMessages)
         Assert.Equal(1, Stats.UnreadPokes)
+        Assert.Equal(4, Stats.UnreadShares)
         Assert.Equal({"1006"}, Stats.FriendRequests)
         Assert.Equal({"4002"}, Stats.GroupInvites)
         Assert.Equal({"3003"}, Stats.EventInvites)
