@@ -1727,7 +1727,7 @@ Partial Public Class FacebookRestClient
         ' The array is kept longer than the number of ids, so callers must use the returned count
         ' rather than its length.
         ReDim ReceivedIDs(1)
-        Do While (InStr(Temp2, ",") <> 0) And (Temp2 <> "")
+        Do While (InStr(Temp2, ",") <> 0) And (Temp2 <> ",")
             Temp4 = Mid(Temp2, 1, InStr(Temp2, ",") - 1)
             Temp2 = Mid(Temp2, InStr(Temp2, ",") + 1)
             ReDim Preserve ReceivedIDs(Count + 1)
@@ -1820,7 +1820,7 @@ Partial Public Class FacebookRestClient
         ' As in notificationsSend, the array ends up longer than the number of ids, so use the
         ' returned count.
         ReDim ReceivedIDs(1)
-        Do While (InStr(Temp2, ",") <> 0) And (Temp2 <> "")
+        Do While (InStr(Temp2, ",") <> 0) And (Temp2 <> ",")
             Temp4 = Mid(Temp2, 1, InStr(Temp2, ",") - 1)
             Temp2 = Mid(Temp2, InStr(Temp2, ",") + 1)
             ReDim Preserve ReceivedIDs(Count + 1)

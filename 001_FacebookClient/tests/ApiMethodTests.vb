@@ -171,6 +171,7 @@ Public Class ApiMethodTests
         Dim Received() As String = Nothing
         Assert.Equal(2, Client.notificationsSend({"1002", "1004", "1006"}, "tried the app", Received))
         Assert.Equal({"1002", "1004"}, Received.Take(2))
+        Assert.Equal(0, Client.notificationsSend({"1006"}, "tried the app", Received))
     End Sub
 
     <Fact>
@@ -178,6 +179,7 @@ Public Class ApiMethodTests
         Dim Received() As String = Nothing
         Assert.Equal(1, Client.notificationsSendEMail({"1002", "1003"}, "Hello", "Plain text", "", Received))
         Assert.Equal("1002", Received(0))
+        Assert.Equal(0, Client.notificationsSendEMail({"1003"}, "Hello", "Plain text", "", Received))
     End Sub
 
 #End Region
