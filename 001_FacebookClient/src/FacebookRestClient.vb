@@ -3349,6 +3349,7 @@ Partial Public Class FacebookRestClient
             TempString = GetXMLData(Eventxml(i), "venue")
             FBEvent(i).Venue = New LocationInfo
             If TempString <> "" Then
+                FBEvent(i).Venue.Street = GetXMLData(Eventxml(i), "street")
                 FBEvent(i).Venue.City = GetXMLData(Eventxml(i), "city")
                 FBEvent(i).Venue.State = GetXMLData(Eventxml(i), "state")
                 FBEvent(i).Venue.Country = GetXMLData(Eventxml(i), "country")

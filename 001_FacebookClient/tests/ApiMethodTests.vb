@@ -86,6 +86,7 @@ Public Class ApiMethodTests
         Assert.True(Client.eventsGet("3001", One))
         Assert.Equal("Launch party", One.Name)
         Assert.Equal("Palo Alto", One.Venue.City)
+        Assert.Equal("1 Main Street", One.Venue.Street)
     End Sub
 
     <Fact>
