@@ -2404,7 +2404,7 @@ Partial Public Class FacebookRestClient
         webClient.Headers.Add("MIME-Version", "1.0")
 
         'Combine the MIME header and the image into one bytestream
-        Dim PostData() As Byte = Encoding.ASCII.GetBytes(ImageMimeData)
+        Dim PostData() As Byte = Encoding.UTF8.GetBytes(ImageMimeData)
         Dim TotalLength As Integer = PostData.Length
         ' Makes room for the header bytes, the JPEG bytes and the 31-byte closing boundary, which
         ' is CRLF, "--PhotoUploadDataBoundary--" and CRLF.
@@ -2436,7 +2436,7 @@ Partial Public Class FacebookRestClient
             Return False
         End Try
 
-        Dim Response As String = Encoding.ASCII.GetString(ResponseBytes)
+        Dim Response As String = Encoding.UTF8.GetString(ResponseBytes)
 
         'If there were errors, ignore the rest of the function
         If IsFacebookError(Response) Then
@@ -3489,7 +3489,7 @@ Partial Public Class FacebookRestClient
                 PostData = PostData & "&"
             End If
 
-            PostData = PostData & Parameters.Keys(i) & "=" & Parameters(i)
+            PostData = PostData & Parameters.Keys(i) & "=" & WebUtility.UrlEncode(Parameters(i))
         Next
 
         Dim webClient As New WebClient()
@@ -3514,7 +3514,7 @@ Partial Public Class FacebookRestClient
             Return ""
         End Try
 
-        Return System.Text.Encoding.ASCII.GetString(ResponseBytes)
+        Return System.Text.Encoding.UTF8.GetString(ResponseBytes)
     End Function
 
     'Given a collection of name value pairs, generate a signature that Facebook will accept

@@ -247,9 +247,9 @@ Public Class ApiMethodTests
     Public Sub PhotosUpload()
         Dim Info As FB.Photo = Nothing
         Using Picture As New Bitmap(1208, 906)
-            Assert.True(Client.photosUpload("2002", "Sunset", Picture, Info))
+            Assert.True(Client.photosUpload("2002", "Zoë's sunset", Picture, Info))
         End Using
-        Assert.Equal({"2002", "Sunset", "1001"}, {Info.AlbumID, Info.Caption, Info.Owner})
+        Assert.Equal({"2002", "Zoë's sunset", "1001"}, {Info.AlbumID, Info.Caption, Info.Owner})
         Dim Photos() As FB.Photo = Nothing
         Assert.Equal(1, Client.photosGet("2002", {Info.PhotoID}, Photos))
     End Sub
@@ -305,9 +305,9 @@ Public Class ApiMethodTests
     <Fact>
     Public Sub UsersSetStatusThenClear()
         Dim Alice As FB.FacebookProfile = Nothing
-        Assert.True(Client.usersSetStatus("is 100% sure + testing", True))
+        Assert.True(Client.usersSetStatus("is 100% sure + testing & 1 = 1 with Zoë", True))
         Client.usersGetInfo("1001", Alice)
-        Assert.Equal("is 100% sure + testing", Alice.CurrentStatus.Status)
+        Assert.Equal("is 100% sure + testing & 1 = 1 with Zoë", WebUtility.HtmlDecode(Alice.CurrentStatus.Status))
         Assert.True(Client.usersSetStatus(True))
         Client.usersGetInfo("1001", Alice)
         Assert.Equal("", Alice.CurrentStatus.Status)

@@ -8,6 +8,7 @@
 // into a session for the graph's "login_uid". Answers are the XML the library reads, with empty
 // elements written <x></x>: the library's GetXMLData finds nothing of a name written <x/> anywhere.
 using System.Globalization;
+using System.Net;
 using System.Security.Cryptography;
 using System.Text;
 using System.Text.Json.Nodes;
@@ -130,8 +131,8 @@ sealed class FacebookRest
         }
     }
 
-    // The parameters, as callRemoteMethod posts them (key=value joined by "&", values not encoded,
-    // so taken as sent), or multipart as photosUpload posts them.
+    // The parameters, as callRemoteMethod posts them (url-encoded UTF-8 key=value pairs joined by
+    // "&"), or multipart as photosUpload posts them (text parts in UTF-8).
     static Call Parse(HttpRequest request)
     {
         var call = new Call();
@@ -149,15 +150,15 @@ sealed class FacebookRest
                 if (head.Contains("filename=", StringComparison.OrdinalIgnoreCase))
                     call.File = Encoding.Latin1.GetBytes(value);
                 else
-                    call.Args.Add(new(Regex.Match(head, "(?<!file)name=\"([^\"]*)\"").Groups[1].Value, value));
+                    call.Args.Add(new(Regex.Match(head, "(?<!file)name=\"([^\"]*)\"").Groups[1].Value, Encoding.UTF8.GetString(Encoding.Latin1.GetBytes(value))));
             }
         }
         else
         {
-            foreach (var pair in Encoding.ASCII.GetString(request.Body).Split('&', StringSplitOptions.RemoveEmptyEntries))
+            foreach (var pair in Encoding.UTF8.GetString(request.Body).Split('&', StringSplitOptions.RemoveEmptyEntries))
             {
                 var i = pair.IndexOf('=');
-                call.Args.Add(i < 0 ? new(pair, "") : new(pair[..i], pair[(i + 1)..]));
+                call.Args.Add(i < 0 ? new(WebUtility.UrlDecode(pair), "") : new(WebUtility.UrlDecode(pair[..i]), WebUtility.UrlDecode(pair[(i + 1)..])));
             }
         }
         foreach (var a in call.Args) call.P[a.Key] = a.Value;
