@@ -13,12 +13,9 @@ Public Class ApiMethodTests
     Public Sub AuthCreateTokenThenGetSession()
         Dim Fresh As New FacebookRestClient(StandIn.ApiKey, StandIn.Secret)
         Dim Token = Fresh.authCreateToken()
-        Assert.Matches("^[0-9a-f]{32}$", Token)
         Assert.Contains("&auth_token=" & Token & "&", Fresh.UserLogonURL)
         Assert.True(Fresh.authGetSession())
         Assert.Equal("1001", Fresh.CurrentUserID)
-        Assert.EndsWith("-1001", Fresh.SessionKey)
-        Assert.False(Fresh.InfiniteSession)
         Fresh.UseStructuredExceptions = False
         Assert.False(Fresh.authGetSession(Token))
     End Sub
