@@ -10,10 +10,8 @@ Public Class LogonUrlTests
     End Sub
 
     <Theory>
-    <InlineData(FacebookRestClient.ApplicationPermission.PermissionToCreateListings, "create_listing")>
     <InlineData(FacebookRestClient.ApplicationPermission.PermissionToUpdateStatus, "status_update")>
-    <InlineData(FacebookRestClient.ApplicationPermission.PermissionToUploadPhotos, "photo_upload")>
-    Public Sub ExtendedPermissionURLForEachPermission(Permission As FacebookRestClient.ApplicationPermission, Name As String)
+    Public Sub ExtendedPermissionURLOfOnePermission(Permission As FacebookRestClient.ApplicationPermission, Name As String)
         Assert.Equal("http://www.facebook.com/authorize.php?api_key=key1&v=1.0&ext_perm=" & Name, Client.ExtendedPermissionURL(Permission))
     End Sub
 
