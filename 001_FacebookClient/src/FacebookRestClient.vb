@@ -3554,7 +3554,7 @@ Partial Public Class FacebookRestClient
         ' Trim runs on the whole text after the secret is appended, so spaces at its very start or
         ' end, such as trailing spaces of the secret, are not hashed.
         StringToHash = Trim(StringToHash & m_Secret)
-        Source = Encoding.ASCII.GetBytes(StringToHash)
+        Source = Encoding.UTF8.GetBytes(StringToHash)
         Dim Output() As Byte = MD5.ComputeHash(Source)
 
         For i = 0 To Output.Length - 1

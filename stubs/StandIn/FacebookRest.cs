@@ -193,7 +193,7 @@ sealed class FacebookRest
     {
         var text = string.Concat(args.Where(a => a.Key != "sig").OrderBy(a => a.Key, StringComparer.InvariantCulture)
                                      .Select(a => a.Key + "=" + a.Value)) + secret;
-        return Convert.ToHexStringLower(MD5.HashData(Encoding.ASCII.GetBytes(text)));
+        return Convert.ToHexStringLower(MD5.HashData(Encoding.UTF8.GetBytes(text)));
     }
 
     string GetSession(Call c)
