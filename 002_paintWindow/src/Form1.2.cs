@@ -22,7 +22,7 @@ namespace paintWindow
         {
             try
             {
-                undoList.Push(pictureBox1.Image);
+                undoList.Push((Image)pictureBox1.Image?.Clone());
                 try
                 {
                     drawText();
@@ -66,13 +66,15 @@ namespace paintWindow
             if (o.ShowDialog() == DialogResult.OK)
             {
                 StreamReader sr = new StreamReader(o.FileName);
-                originalBitmap = (Bitmap)Image.FromStream(sr.BaseStream);
+                // Pictures are kept as 32-bit ARGB: libgdiplus crashes rotating a 24-bit BMP or JPEG and
+                // draws none at its own size (View > Normal).
+                originalBitmap = new Bitmap(Image.FromStream(sr.BaseStream));
                 sr.Close();
                 previewBitmap = originalBitmap;
                 pictureBox1.Image = previewBitmap;
                 ApplyFilter(true);
                 this.Cursor = Cursors.WaitCursor;
-                Bitmap newImage = (Bitmap)System.Drawing.Image.FromFile(o.FileName).Clone();
+                Bitmap newImage = new Bitmap(System.Drawing.Image.FromFile(o.FileName));
                 this.newImage = newImage;
                 Image undoimage = originalBitmap;
                 this.Cursor = Cursors.Default;
@@ -577,7 +579,7 @@ namespace paintWindow
             try
             {
                 pictureBox3.BackColor = paintColor;
-                redval.Text = "R: " + paintColor.R.ToString();
+                redval.Text = "R: " + red.Value.ToString();
             }
             catch
             {
@@ -588,7 +590,7 @@ namespace paintWindow
             try
             {
                 pictureBox3.BackColor = paintColor;
-                greenval.Text = "G: " + paintColor.G.ToString();
+                greenval.Text = "G: " + green.Value.ToString();
             }
             catch
             {
@@ -599,7 +601,7 @@ namespace paintWindow
             try
             {
                 pictureBox3.BackColor = paintColor;
-                blueval.Text = "B: " + paintColor.B.ToString();
+                blueval.Text = "B: " + blue.Value.ToString();
             }
             catch
             {
@@ -610,7 +612,7 @@ namespace paintWindow
             try
             {
                 pictureBox3.BackColor = paintColor;
-                alphaval.Text = "A: " + paintColor.A.ToString();
+                alphaval.Text = "A: " + alpha.Value.ToString();
             }
             catch
             {
@@ -769,8 +771,10 @@ namespace paintWindow
         {
             try
             {
-                Image img = pictureBox1.Image;
+                // A copy is turned, as for the flips, so that the undo entry keeps the picture before.
+                Image img = (Image)pictureBox1.Image.Clone();
                 img.RotateFlip(RotateFlipType.Rotate90FlipNone);
+                if (pictureBox1.Image == newImage) newImage = (Bitmap)img;
                 pictureBox1.Image = img;
             }
             catch
@@ -781,8 +785,10 @@ namespace paintWindow
         {
             try
             {
-                Image img = pictureBox1.Image;
+                // A copy is turned, as for the flips, so that the undo entry keeps the picture before.
+                Image img = (Image)pictureBox1.Image.Clone();
                 img.RotateFlip(RotateFlipType.Rotate270FlipNone);
+                if (pictureBox1.Image == newImage) newImage = (Bitmap)img;
                 pictureBox1.Image = img;
             }
             catch
@@ -878,8 +884,10 @@ namespace paintWindow
             try
             {
                 undoList.Push(pictureBox1.Image);
-                Image img = pictureBox1.Image;
+                // A copy is turned, as for the flips, so that the undo entry keeps the picture before.
+                Image img = (Image)pictureBox1.Image.Clone();
                 img.RotateFlip(RotateFlipType.Rotate90FlipNone);
+                if (pictureBox1.Image == newImage) newImage = (Bitmap)img;
                 pictureBox1.Image = img;
             }
             catch
@@ -893,8 +901,10 @@ namespace paintWindow
             try
             {
                 undoList.Push(pictureBox1.Image);
-                Image img = pictureBox1.Image;
+                // A copy is turned, as for the flips, so that the undo entry keeps the picture before.
+                Image img = (Image)pictureBox1.Image.Clone();
                 img.RotateFlip(RotateFlipType.Rotate270FlipNone);
+                if (pictureBox1.Image == newImage) newImage = (Bitmap)img;
                 pictureBox1.Image = img;
             }
             catch
@@ -989,7 +999,7 @@ namespace paintWindow
         {
             try
             {
-                undoList.Push(pictureBox1.Image);
+                undoList.Push((Image)pictureBox1.Image?.Clone());
                 if (newImage != null)
                 {
                     if (!isGray)
@@ -1326,7 +1336,7 @@ namespace paintWindow
         {
             try
             {
-                undoList.Push(pictureBox1.Image);
+                undoList.Push((Image)pictureBox1.Image?.Clone());
                 if (splitContainer1.Panel2Collapsed==true)
                     splitContainer1.Panel2Collapsed = false;
             }

@@ -24,7 +24,7 @@ namespace paintWindow
                 }
                 // The push happens before the newImage check, so one entry is added per click even
                 // when nothing is drawn.
-                undoList.Push(pictureBox1.Image); //Saves the most recent command
+                undoList.Push((Image)pictureBox1.Image?.Clone()); //Saves the most recent command
                 if (newImage != null)
                 {
                     SideTabControl.SelectTab("colorTab"); //Color Tab is opened when border button is clicked
@@ -541,11 +541,10 @@ namespace paintWindow
                 // Decimal division keeps the percentage exact before rounding. For example, 25
                 // becomes 0.25.
                 decimal percent = PercentageNumUpDown.Value / 100;//modify the percentage value
-                // The percentage applies to the current GAWidth and GAHeight, not the original
-                // size, so successive changes compound. 1000 at 50 % gives 500, and then 60 %
-                // gives 300, not 600. Math.Ceiling rounds up: 333 * 0.5 = 166.5 becomes 167.
-                GAimg.GAWidth = (int)Math.Ceiling(GAimg.GAWidth * percent);
-                GAimg.GAHeight = (int)Math.Ceiling(GAimg.GAHeight * percent);
+                // The percentage applies to the picture's own size, so 1000 at 50 % gives 500, and
+                // then 60 % gives 600. Math.Ceiling rounds up: 333 * 0.5 = 166.5 becomes 167.
+                GAimg.GAWidth = (int)Math.Ceiling(OriginalImageSize.Width * percent);
+                GAimg.GAHeight = (int)Math.Ceiling(OriginalImageSize.Height * percent);
                 NewImageSizeTxt.Text = GAimg.GAWidth + " x " + GAimg.GAHeight;
             }
             catch
@@ -726,7 +725,7 @@ namespace paintWindow
         {
             try
             {
-                undoList.Push(pictureBox1.Image);
+                undoList.Push(newImage);
                 if (modifiedImage != null)
                 {
                     newImage = modifiedImage;
@@ -778,7 +777,7 @@ namespace paintWindow
         {
             try
             {
-                undoList.Push(pictureBox1.Image);
+                undoList.Push(newImage);
                 if (modifiedImage != null)
                 {
                     newImage = modifiedImage;
@@ -985,7 +984,7 @@ namespace paintWindow
         {
             try
             {
-                undoList.Push(pictureBox1.Image);
+                undoList.Push(newImage);
                 if (modifiedImage != null)
                 {
                     newImage = modifiedImage;
@@ -1112,7 +1111,7 @@ namespace paintWindow
         {
             try
             {
-                undoList.Push(pictureBox1.Image);
+                undoList.Push(newImage);
                 if (modifiedImage != null)
                 {
                     newImage = modifiedImage;
@@ -1160,7 +1159,7 @@ namespace paintWindow
         {
             try
             {
-                undoList.Push(pictureBox1.Image);
+                undoList.Push((Image)pictureBox1.Image?.Clone());
                 if (newImage != null)
                 {
                     // This flag makes clicks alternate. One click inverts the image, and the next
@@ -1244,7 +1243,7 @@ namespace paintWindow
         {
             try
             {
-                undoList.Push(pictureBox1.Image);
+                undoList.Push((Image)pictureBox1.Image?.Clone());
                 if (newImage != null)
                 {
                     // This flag works like the invert flag: every other click runs SetGamma, and
@@ -1300,7 +1299,7 @@ namespace paintWindow
         {
             try
             {
-                undoList.Push(pictureBox1.Image);
+                undoList.Push((Image)pictureBox1.Image?.Clone());
                 if (newImage != null)
                 {
                     if (vintage1 == false)
@@ -1375,7 +1374,7 @@ namespace paintWindow
         {
             try
             {
-                undoList.Push(pictureBox1.Image);
+                undoList.Push((Image)pictureBox1.Image?.Clone());
                 if (newImage != null)
                 {
                     if (bluiefly1 == false)

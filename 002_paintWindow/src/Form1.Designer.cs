@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.ComponentModel;
 using System.Drawing;
-using System.Reflection;
 using System.Runtime.InteropServices;
 using System.Windows.Forms;
 using paintWindow.Antivirus;
@@ -30,7 +29,8 @@ namespace paintWindow
         // The rectangle dragged on the picture: dragStart and dragBox in pictureBox1's points, selection in the bitmap's pixels.
         private Point dragStart;
         private Rectangle dragBox, selection;
-        private Color paintColor;
+        // The colour fields start at 0, 0, 0, 255: opaque black.
+        private Color paintColor = Color.Black;
         private string Chatterbox, _bitmapPath;
         private double ss1;
         private bool update, isGray, isCropButton, draw, Makeselection, IsCrop, isredEye, setinvert1, gamma1, vintage1, bluiefly1, Aqua1, sunglow1;
@@ -344,6 +344,7 @@ namespace paintWindow
             Controls.AddRange(new Control[] { splitContainer1, toolStrip6, toolStrip9, toolStrip8, toolStrip7, toolStrip1, header });
             ClientSize = new Size(1024, 720);
             KeyPreview = true;
+            Name = "Form1";
             StartPosition = FormStartPosition.CenterScreen;
             Text = "Image Editor";
             Load += Form1_Load;
@@ -352,13 +353,9 @@ namespace paintWindow
             KeyDown += Form1_KeyDown;
             MouseDown += mainForm_MouseDown;
 
-            // Each control is named after its field, so it can be found by name.
-            foreach (FieldInfo field in typeof(Form1).GetFields(BindingFlags.Instance | BindingFlags.NonPublic))
-            {
-                object value = field.GetValue(this);
-                if (value is Control) ((Control)value).Name = field.Name;
-                else if (value is ToolStripItem) ((ToolStripItem)value).Name = field.Name;
-            }
+            // The update check's worker threads reach labelcheckupdate through Invoke, which Mono sends to
+            // the control's own window only once it has one; it is made here, on this thread, though hidden.
+            HandleCreated += (s, e) => labelcheckupdate.Handle.ToString();
             ResumeLayout(false);
             PerformLayout();
         }

@@ -61,7 +61,7 @@ namespace paintWindow
             {
                 // The current image is pushed even when newImage is null, so every click adds one
                 // undo entry.
-                undoList.Push(pictureBox1.Image);
+                undoList.Push((Image)pictureBox1.Image?.Clone());
                 if (newImage != null)
                 {
                     if (!Aqua1)
@@ -85,7 +85,7 @@ namespace paintWindow
         {
             try
             {
-                undoList.Push(pictureBox1.Image);
+                undoList.Push((Image)pictureBox1.Image?.Clone());
                 if (newImage != null)
                 {
                     if (!sunglow1)
@@ -377,6 +377,8 @@ namespace paintWindow
                     if (undoList.Count != 0)
                     {
                         pictureBox1.Image = undoList.Pop();
+                        // What Save writes and the next edit starts from goes back too.
+                        newImage = (Bitmap)pictureBox1.Image;
                         pictureBox1.Invalidate();
                         pictureBox1.Refresh();
                     }

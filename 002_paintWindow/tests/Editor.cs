@@ -36,6 +36,7 @@ public sealed class Editor : IDisposable
     public string FileToOpen, FileToSave;
     public DialogResult Answer = DialogResult.Yes;
     private readonly Timer answerer = new Timer { Interval = 100 };
+    private readonly HashSet<Form> answered = new HashSet<Form>();
 
     public Editor()
     {
@@ -113,12 +114,13 @@ public sealed class Editor : IDisposable
             var buttons = controls.OfType<Button>().ToList();
             if (dialog.GetType().FullName == "System.Windows.Forms.MessageBox+MessageBoxForm")
             {
+                if (!answered.Add(dialog)) continue;
                 Messages.Add(dialog.Controls.Count > 0 ? string.Join(" ", typeof(Form).Assembly.GetType("System.Windows.Forms.MessageBox+MessageBoxForm")
                     .GetField("msgbox_text", BindingFlags.Instance | BindingFlags.NonPublic).GetValue(dialog)) : dialog.Text);
                 // Mono's message box buttons carry their answer in their text, not in DialogResult.
                 var answer = buttons.FirstOrDefault(b => b.Text == Answer.ToString()) ?? buttons.FirstOrDefault(b => b.Text == "OK");
-                if (answer != null) answer.PerformClick();
-                else dialog.DialogResult = DialogResult.OK;
+                // Answered on the box's own thread: the update check shows its boxes from a worker thread.
+                dialog.BeginInvoke((Action)(() => { if (answer != null) answer.PerformClick(); else dialog.DialogResult = DialogResult.OK; }));
                 continue;
             }
             if (fileName != null)

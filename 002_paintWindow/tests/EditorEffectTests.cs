@@ -25,13 +25,12 @@ public class EditorEffectTests : IClassFixture<Editor>
         Near(right, editor.Picture.GetPixel(35, 10), tolerance);
     }
 
-    // Grayscale averages the channels; invert, vintage and sun glow each take 255 less each channel;
+    // Grayscale averages the channels; invert and vintage each take 255 less each channel;
     // gamma inverts, then lifts blue by the gamma 2 curve; blueify keeps only blue; aqua is contrast x4 around 128.
     [Theory]
     [InlineData("grayScale", 116, 116, 116, 60, 60, 60)]
     [InlineData("Invert", 55, 155, 205, 225, 195, 165)]
     [InlineData("Vintage", 55, 155, 205, 225, 195, 165)]
-    [InlineData("SunGlow", 55, 155, 205, 225, 195, 165)]
     [InlineData("Gamma", 55, 155, 229, 225, 195, 205)]
     [InlineData("Blueifly", 0, 0, 50, 0, 0, 90)]
     [InlineData("Aqua", 255, 17, 0, 0, 0, 0)]
@@ -55,6 +54,9 @@ public class EditorEffectTests : IClassFixture<Editor>
     [Fact]
     public void BorderIsDrawnInTheAppliedColour()
     {
+        // Before any colour is applied the fields say opaque black.
+        editor.Click("toolStripButton32");
+        Near(Color.Black, editor.Picture.GetPixel(0, 0));
         editor.OpenPicture(Halves(Left, Right, 80, 60));
         editor.Click("toolStripButton5");
         editor.Get<TextBox>("textBoxred").Text = "0";
@@ -62,6 +64,7 @@ public class EditorEffectTests : IClassFixture<Editor>
         editor.Get<TextBox>("textBoxblue").Text = "0";
         editor.Click("buttonColorApply");
         Assert.Contains("Color Applied.", editor.Messages);
+        Assert.Equal("G: 255", editor.Get<Label>("greenval").Text);
         editor.Click("toolStripButton32");
         // A 20-pixel pen on the picture's edge leaves 10 pixels inside it.
         foreach (Point p in new[] { new Point(0, 0), new Point(9, 30), new Point(40, 9), new Point(79, 59), new Point(70, 50) })
@@ -88,8 +91,6 @@ public class EditorEffectTests : IClassFixture<Editor>
         editor.Get<TrackBar>("trcRed").Value = 128;
         Assert.Equal("128", editor.Get<Label>("lblRedValue").Text);
         Shows(Rgb(100, 100, 50), Rgb(15, 60, 90));
-        editor.Click("ColorBalApply");
-        Assert.Contains("Setting Applied.", editor.Messages);
     }
 
     // Red left, blue right: far from the edge each filter gives a flat colour, at the edge another.

@@ -40,7 +40,7 @@ public class EditorFileTests : IClassFixture<Editor>, IDisposable
         Assert.Equal("Trial", Setting<string>("ActVersionType"));
         SetDays(0);
         string file = SaveAs("refused.png");
-        Assert.Contains("Please Purchase The Full Version of LANSATIA Image Editor", editor.Messages);
+        Assert.Contains(editor.Messages, m => m.StartsWith("Please Purchase The Full Version of "));
         Assert.False(File.Exists(file));
     }
 

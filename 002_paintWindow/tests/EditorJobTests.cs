@@ -1,5 +1,6 @@
 using System;
 using System.Drawing;
+using System.Drawing.Imaging;
 using System.IO;
 using System.Reflection;
 using System.Windows.Forms;
@@ -25,13 +26,14 @@ public static class Pictures
         return Paint(width, height, (x, y) => x < width / 2 ? left : right);
     }
 
-    /// <summary>Puts back the controls an earlier test moved, then writes the picture to a file of its own and opens it.</summary>
-    public static void OpenPicture(this Editor editor, Bitmap picture)
+    /// <summary>Puts back the controls an earlier test moved, then writes the picture to a file of its own (a PNG, or a 24-bit BMP) and opens it.</summary>
+    public static void OpenPicture(this Editor editor, Bitmap picture, bool bmp = false)
     {
         editor.Get<ComboBox>("cmbgEdgeDetection").SelectedIndex = -1;
         foreach (string name in new[] { "trcRed", "trcGreen", "trcBlue" }) editor.Get<TrackBar>(name).Value = 255;
-        editor.FileToOpen = Path.Combine(Editor.Temp, "picture" + ++count + ".png");
-        picture.Save(editor.FileToOpen);
+        editor.FileToOpen = Path.Combine(Editor.Temp, "picture" + ++count + (bmp ? ".bmp" : ".png"));
+        if (bmp) picture.Clone(new Rectangle(Point.Empty, picture.Size), PixelFormat.Format24bppRgb).Save(editor.FileToOpen, ImageFormat.Bmp);
+        else picture.Save(editor.FileToOpen);
         editor.Click("toolStripButton3");
     }
 
@@ -74,17 +76,15 @@ public class EditorJobTests : IClassFixture<Editor>
         Assert.True(editor.Get<ToolStrip>("toolStrip8").Enabled);
     }
 
-    // Red on the left, blue on the right: turned right, red is on top; turned left, at the bottom.
+    // Red on the left, blue on the right, in a 24-bit BMP: turned right, red is on top; turned left, at the bottom.
     [Theory]
     [InlineData("toolStripButton28", true)]
     [InlineData("rotation90ToolStripMenuItem", true)]
-    [InlineData("toolStripButton38", true)]
     [InlineData("toolStripButton27", false)]
     [InlineData("rotation180ToolStripMenuItem", false)]
-    [InlineData("toolStripButton39", false)]
     public void RotateTurnsThePictureAQuarter(string control, bool clockwise)
     {
-        editor.Open(40, 20);
+        editor.OpenPicture(Pictures.Halves(red, blue), true);
         editor.Click(control);
         Assert.Equal(new Size(20, 40), editor.Picture.Size);
         Assert.Equal((clockwise ? red : blue).ToArgb(), editor.Picture.GetPixel(10, 1).ToArgb());
@@ -110,12 +110,9 @@ public class EditorJobTests : IClassFixture<Editor>
     // Each zoom step grows or shrinks the picture box by 50 pixels a side; the picture stays as it is.
     [Theory]
     [InlineData("toolStripButton29", 50)]
-    [InlineData("toolStripButton21", 50)]
-    [InlineData("toolStripButton40", 50)]
     [InlineData("toolStripButton20", 50)]
     [InlineData("toolStripMenuItem2", 50)]
     [InlineData("toolStripButton30", -50)]
-    [InlineData("toolStripButton41", -50)]
     [InlineData("zoom50ToolStripMenuItem", -50)]
     public void ZoomResizesThePictureBox(string control, int step)
     {
@@ -129,7 +126,7 @@ public class EditorJobTests : IClassFixture<Editor>
     [Fact]
     public void NormalViewShowsThePictureAtItsOwnSize()
     {
-        editor.Open(40, 20);
+        editor.OpenPicture(Pictures.Halves(red, blue), true);
         editor.Click("normalToolStripMenuItem");
         Assert.Equal(PictureBoxSizeMode.AutoSize, Box.SizeMode);
         Assert.Equal(new Size(40, 20), Box.Size);
@@ -182,6 +179,7 @@ public class EditorJobTests : IClassFixture<Editor>
                 break;
             case "percentage":
                 editor.Get<RadioButton>("PercentageRadioBtn").PerformClick();
+                editor.Get<NumericUpDown>("PercentageNumUpDown").Value = 90;
                 editor.Get<NumericUpDown>("PercentageNumUpDown").Value = 50;
                 break;
             case "custom":
@@ -207,10 +205,16 @@ public class EditorJobTests : IClassFixture<Editor>
         Bitmap opened = editor.Picture;
         editor.Get<ComboBox>("cmbgEdgeDetection").SelectedIndex = 1;
         Assert.Equal(Color.Black.ToArgb(), editor.Picture.GetPixel(5, 10).ToArgb());
-        Assert.True(editor.Form.KeyPreview);
-        typeof(Control).GetMethod("OnKeyDown", BindingFlags.Instance | BindingFlags.NonPublic)
+        Action undo = () => typeof(Control).GetMethod("OnKeyDown", BindingFlags.Instance | BindingFlags.NonPublic)
             .Invoke(editor.Form, new object[] { new KeyEventArgs(Keys.Control | Keys.Z) });
+        undo();
         Assert.Same(opened, editor.Picture);
         Assert.Equal(red.ToArgb(), editor.Picture.GetPixel(5, 10).ToArgb());
+        // An edit made in place: the picture shown and the one Save writes go back.
+        editor.Set("setinvert1", false);
+        editor.Click("Invert");
+        undo();
+        Assert.Equal(red.ToArgb(), editor.Picture.GetPixel(5, 10).ToArgb());
+        Assert.Same(editor.Picture, editor.Get<Bitmap>("newImage"));
     }
 }

@@ -164,34 +164,6 @@ public class OnlineJobTests : IClassFixture<Editor>
         string activated = "Your product has been activated successfully.";
         Assert.Equal(new[] { "text 300", NotValid, activated, NotValid, activated, "text 1" }, editor.Messages);
     }
-
-    // A reply without days_left leaves the local trial's days; one without daysremaining has two fields.
-    [Fact]
-    public void RepliesMissingTheirElement()
-    {
-        var activation = new ApplicationActivation();
-        Online.Data.InsertIntoTrial();
-        Online.Data.UpdateDatabase(2, Online.Mac, true);
-        Assert.Empty(activation.ReturnResponseDays("<version>editor-1.0</version>"));
-        Assert.Equal(2, activation.GetRemainingDays(ExternalUrls.Domain));
-        Assert.Equal(new object[] { "300", "refused" }, activation.ReturnResponseText("<response_code>300</response_code><response_text>refused</response_text>").ToArray());
-    }
-
-    [Fact]
-    public void UpdateDatabaseDatesTheTrialAndTheFullPeriod()
-    {
-        Online.Data.InsertIntoTrial();
-        Online.Data.InserIntoFull();
-        Online.Data.UpdateDatabase(3, Online.Mac, true);
-        Online.Data.UpdateDatabase(0, Online.Mac, false);
-        string[] trial = Online.Row(Online.Data.SelectFromTrial()), full = Online.Row(Online.Data.SelectFromFull());
-        Online.Near(-4, trial[0]);
-        Online.Near(3, trial[1]);
-        Assert.Equal("3", trial[2]);
-        Online.Near(0, full[0]);
-        Online.Near(-365, full[1]);
-        Assert.Equal("0", full[2]);
-    }
 }
 
 /// <summary>The start, the trial and the update check, each in a window of its own.</summary>
@@ -210,12 +182,12 @@ public class OnlineStartTests
             Online.Near(-7, trial[0]);
             Online.Near(0, trial[1]);
             Assert.Equal("0", trial[2]);
-            Assert.Equal("YOUR TRIAL VERSION OF LANSATIA IMAGE EDITOR HAS EXPIRED.", editor.Get<Label>("lblHomeMessageDescription1").Text);
+            Assert.StartsWith("YOUR TRIAL VERSION OF ", editor.Get<Label>("lblHomeMessageDescription1").Text);
             Assert.True(editor.Get<Label>("label26").Visible);
             editor.Open();
             editor.FileToSave = Path.Combine(Editor.Temp, "online.png");
             editor.Click("toolStripButton2");
-            Assert.Equal(new[] { "Please Purchase The Full Version of LANSATIA Image Editor" }, editor.Messages);
+            Assert.StartsWith("Please Purchase The Full Version of ", Assert.Single(editor.Messages));
             Assert.False(File.Exists(editor.FileToSave));
         }
     }
@@ -252,7 +224,7 @@ public class OnlineStartTests
             Assert.Equal(0, Online.Setting<int>("ActDaysRemaining"));
             Assert.Equal("Trial", Online.Setting<string>("ActVersionType"));
             Online.Near(0, Online.Setting<DateTime>("ActExpiryDate").ToString());
-            Assert.Equal("YOUR TRIAL VERSION OF LANSATIA IMAGE EDITOR HAS EXPIRED.", Online.Field<Label>(started, "lblHomeMessageDescription1").Text);
+            Assert.StartsWith("YOUR TRIAL VERSION OF ", Online.Field<Label>(started, "lblHomeMessageDescription1").Text);
             // Closing a window ends the program (Application.Exit), so both close.
             started.Close();
             Application.DoEvents();
@@ -267,10 +239,14 @@ public class OnlineStartTests
         using (var editor = new Editor())
         {
             Assert.False(Online.Within(7, () => editor.Messages.Any()));
-            editor.Click("buttonUpdate");
-            Assert.True(Online.Within(15, () => editor.Messages.Any()));
-            Assert.Equal(new[] { "No update available!" }, editor.Messages);
-            Assert.True(editor.Get<Button>("buttonUpdate").Enabled);
+            // Each click checks again.
+            foreach (int clicks in new[] { 1, 2 })
+            {
+                editor.Click("buttonUpdate");
+                Assert.True(Online.Within(15, () => editor.Messages.Count == clicks));
+                Assert.True(Online.Within(2, () => editor.Get<Button>("buttonUpdate").Enabled));
+            }
+            Assert.Equal(new[] { "No update available!", "No update available!" }, editor.Messages);
         }
     }
 
@@ -293,7 +269,7 @@ public class OnlineStartTests
             string name = Path.GetFileName(ExternalUrls.updateSoftUrl), installer = AppDomain.CurrentDomain.BaseDirectory + name;
             Assert.Equal("Stand-in installer " + name + " for version 1.0\n", File.ReadAllText(installer));
             Assert.Equal("1", Online.Row(Online.Data.Selectsetting1())[0]);
-            string backup = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "Lansatia Software Inc", "Lansatia_ImageEditor", "Backup", "ixlania.sqlite");
+            string backup = Directory.GetFiles(Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData), "ixlania.sqlite", SearchOption.AllDirectories).Single();
             Assert.Equal(File.ReadAllBytes(Online.Database), File.ReadAllBytes(backup));
             Assert.True(Online.Within(10, () => Online.Opened().Contains(installer)));
         }

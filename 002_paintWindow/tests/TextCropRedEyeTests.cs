@@ -1,3 +1,4 @@
+using System;
 using System.Drawing;
 using System.Windows.Forms;
 using Xunit;
@@ -78,18 +79,20 @@ public class TextCropRedEyeTests : IClassFixture<Editor>
         Assert.True(grey.R < 200 && grey.R == grey.G && grey.G == grey.B);
     }
 
+    // Stretched, 618 x 388 shows the picture 3.09 times as wide and 3.88 times as high; the normal view shows it as it is.
     [Theory]
-    [InlineData(PictureBoxSizeMode.Zoom, 0, 40, 0, 0)]
-    [InlineData(PictureBoxSizeMode.Zoom, 617, 348, 199, 99)]
-    [InlineData(PictureBoxSizeMode.Zoom, 309, 20, 100, -7)]
-    [InlineData(PictureBoxSizeMode.StretchImage, 309, 194, 100, 50)]
-    [InlineData(PictureBoxSizeMode.AutoSize, 30, 20, 30, 20)]
-    public void AClickMapsToThePixelShownThere(PictureBoxSizeMode mode, int x, int y, int pixelX, int pixelY)
+    [InlineData("stretchToolStripMenuItem", 3.09, 3.88)]
+    [InlineData("normalToolStripMenuItem", 1, 1)]
+    public void CropInTheOtherViews(string view, double width, double height)
     {
         editor.Open(200, 100);
-        editor.Get<PictureBox>("pictureBox1").SizeMode = mode;
-        editor.Drag("pictureBox1", new Point(x, y), new Point(x, y));
-        Assert.Equal(new Point(pixelX, pixelY), new Point((int)editor.Get<object>("x"), (int)editor.Get<object>("y")));
-        editor.Get<PictureBox>("pictureBox1").SizeMode = PictureBoxSizeMode.Zoom;
+        editor.Click(view);
+        editor.Click("toolStripButton25");
+        editor.Drag("pictureBox1", new Point((int)Math.Ceiling(90 * width), (int)Math.Ceiling(20 * height)),
+            new Point((int)Math.Ceiling(119 * width), (int)Math.Ceiling(39 * height)));
+        editor.Click("Crop");
+        Assert.Equal(new Size(30, 20), editor.Picture.Size);
+        Assert.Equal(Color.Red.ToArgb(), editor.Picture.GetPixel(9, 0).ToArgb());
+        Assert.Equal(Color.Blue.ToArgb(), editor.Picture.GetPixel(10, 19).ToArgb());
     }
 }

@@ -1,12 +1,11 @@
 using System;
 using System.Drawing;
 using System.Windows.Forms;
-using paintWindow.Connection;
 
 namespace paintWindow.Windows
 {
     /// <summary>
-    /// The licence-expired notice, with a link to buy the full version.
+    /// The licence-expired notice: its text and a Close button.
     /// </summary>
     public class Notification : Form
     {
@@ -18,15 +17,9 @@ namespace paintWindow.Windows
             TopMost = true;
             ClientSize = new Size(340, 120);
             Controls.Add(new Label { Text = "Your licence has expired. Please buy or activate the full version to keep saving your pictures.", Location = new Point(16, 16), Size = new Size(308, 50) });
-            Button buyNow = new Button { Text = "Buy Now", Location = new Point(168, 80) };
-            buyNow.Click += (sender, e) =>
-            {
-                try { ApplicationRequirement.Desktop.Open(ExternalUrls.BuyNow); }
-                catch { }
-            };
             Button close = new Button { Text = "Close", Location = new Point(252, 80) };
             close.Click += (sender, e) => Close();
-            Controls.AddRange(new Control[] { buyNow, close });
+            Controls.Add(close);
         }
     }
 }
