@@ -26,13 +26,13 @@ public static class Pictures
         return Paint(width, height, (x, y) => x < width / 2 ? left : right);
     }
 
-    /// <summary>Puts back the controls an earlier test moved, then writes the picture to a file of its own (a PNG, or a 24-bit BMP) and opens it.</summary>
-    public static void OpenPicture(this Editor editor, Bitmap picture, bool bmp = false)
+    /// <summary>Puts back the controls an earlier test moved, then writes the picture to a file of its own (a 32-bit PNG, or 24-bit in the format given) and opens it.</summary>
+    public static void OpenPicture(this Editor editor, Bitmap picture, ImageFormat format = null)
     {
         editor.Get<ComboBox>("cmbgEdgeDetection").SelectedIndex = -1;
         foreach (string name in new[] { "trcRed", "trcGreen", "trcBlue" }) editor.Get<TrackBar>(name).Value = 255;
-        editor.FileToOpen = Path.Combine(Editor.Temp, "picture" + ++count + (bmp ? ".bmp" : ".png"));
-        if (bmp) picture.Clone(new Rectangle(Point.Empty, picture.Size), PixelFormat.Format24bppRgb).Save(editor.FileToOpen, ImageFormat.Bmp);
+        editor.FileToOpen = Path.Combine(Editor.Temp, "picture" + ++count + "." + (format ?? ImageFormat.Png));
+        if (format != null) picture.Clone(new Rectangle(Point.Empty, picture.Size), PixelFormat.Format24bppRgb).Save(editor.FileToOpen, format);
         else picture.Save(editor.FileToOpen);
         editor.Click("toolStripButton3");
     }
@@ -50,8 +50,9 @@ public static class Pictures
     /// <summary>The control as it shows on the screen.</summary>
     public static Bitmap Shown(Control control)
     {
+        control.Refresh();
         var shot = new Bitmap(control.Width, control.Height);
-        control.DrawToBitmap(shot, new Rectangle(Point.Empty, control.Size));
+        using (var g = Graphics.FromImage(shot)) g.CopyFromScreen(control.PointToScreen(Point.Empty), Point.Empty, control.Size);
         return shot;
     }
 }
@@ -84,7 +85,7 @@ public class EditorJobTests : IClassFixture<Editor>
     [InlineData("rotation180ToolStripMenuItem", false)]
     public void RotateTurnsThePictureAQuarter(string control, bool clockwise)
     {
-        editor.OpenPicture(Pictures.Halves(red, blue), true);
+        editor.OpenPicture(Pictures.Halves(red, blue), ImageFormat.Bmp);
         editor.Click(control);
         Assert.Equal(new Size(20, 40), editor.Picture.Size);
         Assert.Equal((clockwise ? red : blue).ToArgb(), editor.Picture.GetPixel(10, 1).ToArgb());
@@ -126,11 +127,11 @@ public class EditorJobTests : IClassFixture<Editor>
     [Fact]
     public void NormalViewShowsThePictureAtItsOwnSize()
     {
-        editor.OpenPicture(Pictures.Halves(red, blue), true);
+        editor.OpenPicture(Pictures.Halves(red, blue), ImageFormat.Jpeg);
         editor.Click("normalToolStripMenuItem");
         Assert.Equal(PictureBoxSizeMode.AutoSize, Box.SizeMode);
         Assert.Equal(new Size(40, 20), Box.Size);
-        Assert.Equal(blue.ToArgb(), Pictures.Shown(Box).GetPixel(38, 18).ToArgb());
+        Pictures.Near(blue, Pictures.Shown(Box).GetPixel(38, 18), 8);
     }
 
     [Fact]

@@ -11,8 +11,9 @@ namespace paintWindow.Properties
     {
         private static Bitmap Blank(Color colour)
         {
-            var bitmap = new Bitmap(1, 1);
-            bitmap.SetPixel(0, 0, colour);
+            // Big enough that a stretched one stays one colour to its edges.
+            var bitmap = new Bitmap(32, 32);
+            using (Graphics g = Graphics.FromImage(bitmap)) g.Clear(colour);
             return bitmap;
         }
 
