@@ -68,13 +68,13 @@ namespace paintWindow
                 StreamReader sr = new StreamReader(o.FileName);
                 // Pictures are kept as 32-bit ARGB: libgdiplus crashes rotating a 24-bit BMP or JPEG and
                 // draws none at its own size (View > Normal).
-                originalBitmap = new Bitmap(Image.FromStream(sr.BaseStream));
+                using (Image opened = Image.FromStream(sr.BaseStream)) originalBitmap = new Bitmap(opened);
                 sr.Close();
                 previewBitmap = originalBitmap;
                 pictureBox1.Image = previewBitmap;
                 ApplyFilter(true);
                 this.Cursor = Cursors.WaitCursor;
-                Bitmap newImage = new Bitmap(System.Drawing.Image.FromFile(o.FileName));
+                Bitmap newImage = new Bitmap(originalBitmap);
                 this.newImage = newImage;
                 Image undoimage = originalBitmap;
                 this.Cursor = Cursors.Default;
