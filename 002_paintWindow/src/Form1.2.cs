@@ -1030,7 +1030,7 @@ namespace paintWindow
                 }
                 if (newImage != null)
                 {
-                    if (pictureBox1.Image.Width <= 3000 || pictureBox1.Image.Height <= 3000)
+                    if (pictureBox1.Width <= 3000 || pictureBox1.Height <= 3000)
                     {
                         this.Cursor = System.Windows.Forms.Cursors.WaitCursor;
                         zoomIn();
@@ -1049,7 +1049,7 @@ namespace paintWindow
         private void toolStripButton21_Click_1(object sender, EventArgs e)
         {
             try {
-                if (pictureBox1.Image.Width <= 6000 || pictureBox1.Image.Height <= 6000)
+                if (pictureBox1.Width <= 6000 || pictureBox1.Height <= 6000)
                 {
                     this.Cursor = System.Windows.Forms.Cursors.WaitCursor;
                     zoomIn();
@@ -1108,7 +1108,6 @@ namespace paintWindow
                 }
                 if (newImage != null)
                 {
-                    undoList.Push(pictureBox1.Image);
                     try
                     {
                         rotateClockwise();
@@ -1129,7 +1128,6 @@ namespace paintWindow
                 }
                 if (newImage != null)
                 {
-                    undoList.Push(pictureBox1.Image);
                     try
                     {
                         rotateAnticlockwise();
@@ -1178,6 +1176,7 @@ namespace paintWindow
                 else
                 {
                     PrintDocument pd = new PrintDocument();
+                    pd.PrinterSettings = Printings.PrinterSettings;
                     pd.PrintPage += new PrintPageEventHandler(PrintPage);
                     pd.Print();
                 }

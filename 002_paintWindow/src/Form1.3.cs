@@ -31,8 +31,8 @@ namespace paintWindow
                     ShowSideToolBar();
                     if (paintColor.R >= 0 && paintColor.G >= 0 && paintColor.B >= 0)
                     {
-                        Graphics g = Graphics.FromImage(pictureBox1.Image);
-                        DrawBitmapWithBorder((Bitmap)pictureBox1.Image, new Point(0, 0), g, paintColor, 20f); //Color is selected within the palette
+                        using (Graphics g = Graphics.FromImage(pictureBox1.Image))
+                            DrawBitmapWithBorder((Bitmap)pictureBox1.Image, new Point(0, 0), g, paintColor, 20f); //Color is selected within the palette
                     }
 
                     else
@@ -63,6 +63,8 @@ namespace paintWindow
                 // falls outside the bitmap, so roughly 10 px of border shows on each side. Width -
                 // 1 and Height - 1 are used because DrawRectangle covers width + 1 pixels.
                 graph.DrawRectangle(frame, 0, 0 , image2 .Width -1, image2 .Height -1 );
+                graph.Dispose();
+                frame.Dispose();
                 pictureBox1.Image = image2;
                     newImage = (Bitmap)pictureBox1.Image;
 
@@ -213,6 +215,8 @@ namespace paintWindow
                 processedImg = System.Drawing.Graphics.FromImage(bmpDestination);
                 processedImg.DrawImage(pImg, new Rectangle(0, 0, bmpDestination.Width + 1, bmpDestination.Height + 1),
                                             0, 0, bmpDestination.Width + 1, bmpDestination.Height + 1, GraphicsUnit.Pixel, attributes);
+                processedImg.Dispose();
+                attributes.Dispose();
                 // Then the image size is set by the size of the original image and the color adjustments are applied using the obtained matrix attributes
                 pictureBox1.Image = bmpDestination;
             }
@@ -646,16 +650,17 @@ namespace paintWindow
 
                 //Creation of a new image
                 Bitmap bmp = new Bitmap(width, height, PixelFormat.Format32bppArgb);
-                // The bitmap is sized from PrimaryScreen, while the copy is taken from the bounds
-                // of AllScreens[0]. CopyFromScreen takes that screen's top-left corner and places
-                // it at 0, 0 in the bitmap.
-                Rectangle bounds2 = Screen.AllScreens[0].Bounds;//the bounds of the first screen
+                // The copy is taken from the same primary screen the bitmap is sized from.
+                // CopyFromScreen takes that screen's top-left corner and places it at 0, 0 in the
+                // bitmap.
+                Rectangle bounds2 = bounds;//the bounds of the primary screen
 
                 //using a bitmap we store the screen that we captured
                 Graphics g = Graphics.FromImage(bmp);
 
 
                 g.CopyFromScreen(bounds2.Left, bounds2.Top, 0, 0, bounds2.Size);
+                g.Dispose();
 
 
                 // The message is shown before the save dialog, so the capture is already taken
@@ -666,6 +671,7 @@ namespace paintWindow
                 {
                     bmp.Save(sDlg.FileName);
                 }
+                bmp.Dispose();
             }
             catch
             {
@@ -706,8 +712,9 @@ namespace paintWindow
                     // creates a new HSL for the current value of the loop 
                     HSL hueColour = new HSL(i, 1, 0.5f);
                     // and draws a line on the picture box with the colour of the HSL returned and incrementing to the right by 1 pixel 
-                    g.DrawLine(new Pen(hueColour.RGB), i, 0, i, huePictureBox.Height);
+                    using (Pen pen = new Pen(hueColour.RGB)) g.DrawLine(pen, i, 0, i, huePictureBox.Height);
                 }
+                g.Dispose();
                 // sets the pictire box image to the newly created one 
                 huePictureBox.Image = curHue;
             }

@@ -6,6 +6,7 @@ using paintWindow.Antivirus;
 using paintWindow.Connection;
 using paintWindow.ApplicationRequirement;
 using paintWindow.Windows;
+using paintWindow.Logs;
 
 namespace paintWindow
 {
@@ -124,13 +125,13 @@ namespace paintWindow
                 {
                     switch (PredefinedSizeCombo.SelectedIndex)
                     {
-                        // Only cases 0 and 5 produce an image. Case 0 gives a new bitmap the size
-                        // of the picture box, and case 5 copies the displayed image. Cases 1 to 4
-                        // only set the GAimg size.
+                        // Only cases 0 and 5 produce an image. Case 0 gives the source bitmap at
+                        // the size of the picture box, and case 5 copies the displayed image. Cases
+                        // 1 to 4 only set the GAimg size.
                         case 0:
                             GAimg.GAWidth = 1024;
                             GAimg.GAHeight = 768;
-                            bitmap2 = new Bitmap(pictureBox1.Width, pictureBox1.Height);
+                            bitmap2 = new Bitmap(bitmap, pictureBox1.Width, pictureBox1.Height);
                             break;
                         case 1:
                             GAimg.GAWidth = 800;
@@ -400,10 +401,10 @@ namespace paintWindow
             {
                 if (e.KeyCode == Keys.Z && e.Control)
                 {
-                    // This pops twice, and each Text assignment can raise a TextChanged handler
-                    // that pushes onto undoList1 again. An empty stack throws here and the catch
-                    // swallows it.
-                    textBox1.Text = undoList1.Pop();
+                    // The top is the text as it stands; the one below it is put back, and
+                    // TextChanged pushes it again as the text that stands. An empty stack throws
+                    // here and the catch swallows it.
+                    undoList1.Pop();
                     toolStripTextBox2.Text = undoList1.Pop();
                 }
             }
@@ -605,15 +606,25 @@ namespace paintWindow
                         }
                     }
                 }
-                // Restores the controls on both the online and the offline path. An exception
-                // before this point returns without restoring them.
+                // Restores the controls on both the online and the offline path; an error restores
+                // them in the catch below.
                 labelcheckupdate.Invoke((Action)(() => labelcheckupdate.Visible = false));
                 buttonUpdate.Invoke((Action)(() => buttonUpdate.Enabled = true));
                 buttonUpdate.Invoke((Action)(() => buttonUpdate.Cursor = Cursors.Hand));
                 activateBtn.Invoke((Action)(() => activateBtn.Enabled = true));
                 activateBtn.Invoke((Action)(() => activateBtn.Cursor = Cursors.Hand));
             }
-            catch (Exception) { return; }
+            catch (Exception ex)
+            {
+                ErrorLog.CreateLogFile("Form1-checkUpdate" + ex.Message);
+                try
+                {
+                    Invoke((Action)(() => { labelcheckupdate.Visible = false; buttonUpdate.Enabled = activateBtn.Enabled = true; buttonUpdate.Cursor = activateBtn.Cursor = Cursors.Hand; }));
+                    if (type == 1)
+                        MessageBox.Show(this, "Unable to check for update. Please try again later.", "LansaTia Image Editor", MessageBoxButtons.OK, MessageBoxIcon.Asterisk);
+                }
+                catch (Exception) { return; }
+            }
         }
 
         // Manual color apply button

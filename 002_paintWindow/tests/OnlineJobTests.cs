@@ -156,6 +156,49 @@ public class OnlineJobTests : IClassFixture<Editor>
         Assert.Empty(Online.Opened());
     }
 
+    // A download that the user cancels (here while a local server holds back the reply, which it
+    // sends afterwards), or that fails, installs nothing and records no new version.
+    [Theory]
+    [InlineData(true)]
+    [InlineData(false)]
+    public void UpdateDownloadCancelledOrFailedInstallsNothing(bool cancel)
+    {
+        string url = ExternalUrls.updateSoftUrl, version = Online.Row(Online.Data.Selectsetting1())[0];
+        IWebProxy online = WebRequest.DefaultWebProxy;
+        var server = new TcpListener(IPAddress.Loopback, 0);
+        server.Start();
+        try
+        {
+            if (cancel) WebRequest.DefaultWebProxy = new WebProxy();
+            ExternalUrls.updateSoftUrl = cancel ? "http://127.0.0.1:" + ((IPEndPoint)server.LocalEndpoint).Port + "/setup.exe"
+                : ExternalUrls.Domain + "image_editor_service/usa/missing.txt";
+            using (var form = new paintWindow.Windows.Updateversions("Software", "2.0"))
+            {
+                form.Show();
+                if (cancel)
+                {
+                    Assert.True(Online.Within(10, server.Pending));
+                    using (TcpClient client = server.AcceptTcpClient())
+                    {
+                        Online.Field<Button>(form, "btndownloadesighn").PerformClick();
+                        byte[] reply = System.Text.Encoding.ASCII.GetBytes("HTTP/1.1 200 OK\r\nContent-Length: 5\r\nConnection: close\r\n\r\nsetup");
+                        try { client.GetStream().Write(reply, 0, reply.Length); } catch (IOException) { }
+                    }
+                }
+                Online.Within(3, () => false);
+            }
+        }
+        finally
+        {
+            ExternalUrls.updateSoftUrl = url;
+            WebRequest.DefaultWebProxy = online;
+            server.Stop();
+        }
+        Assert.StartsWith(cancel ? "Update cancel by user!" : "Update failed: The remote server returned an error: (404)", Assert.Single(editor.Messages));
+        Assert.Equal(version, Online.Row(Online.Data.Selectsetting1())[0]);
+        Assert.Empty(Online.Opened());
+    }
+
     [Fact]
     public void ValidateKeyShowsTheVerdictOfEachCode()
     {
@@ -247,8 +290,20 @@ public class OnlineStartTests
                 Assert.True(Online.Within(2, () => editor.Get<Button>("buttonUpdate").Enabled));
             }
             Assert.Equal(new[] { "No update available!", "No update available!" }, editor.Messages);
+            // A reply with no version in it: the user is told, and the buttons come back.
+            string url = ExternalUrls.UpdateVersion;
+            ExternalUrls.UpdateVersion = ExternalUrls.Domain + "no-such-page";
+            try
+            {
+                editor.Click("buttonUpdate");
+                Assert.True(Online.Within(15, () => editor.Messages.Count == 3));
+            }
+            finally { ExternalUrls.UpdateVersion = url; }
+            Assert.Equal("Unable to check for update. Please try again later.", editor.Messages[2]);
+            Assert.True(Online.Within(2, () => editor.Get<Button>("buttonUpdate").Enabled && editor.Get<Button>("activateBtn").Enabled));
         }
     }
+
 
     [Fact]
     public void NewerVersionIsDownloadedRecordedAndBackedUp()

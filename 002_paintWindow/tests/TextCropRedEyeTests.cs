@@ -1,5 +1,6 @@
 using System;
 using System.Drawing;
+using System.Reflection;
 using System.Windows.Forms;
 using Xunit;
 
@@ -38,6 +39,19 @@ public class TextCropRedEyeTests : IClassFixture<Editor>
         }
         Assert.True(White(120, 50));
         Assert.False(White(0, 0));
+    }
+
+    [Fact]
+    public void CtrlZInTheToolbarTextBoxPutsBackTheTextBefore()
+    {
+        var box = editor.Get<ToolStripTextBox>("toolStripTextBox2");
+        string drawn = editor.Get<TextBox>("textBox1").Text;
+        box.Text = "Hello";
+        box.Text = "Hello world";
+        typeof(Control).GetMethod("OnKeyDown", BindingFlags.Instance | BindingFlags.NonPublic)
+            .Invoke(box.TextBox, new object[] { new KeyEventArgs(Keys.Control | Keys.Z) });
+        Assert.Equal("Hello", box.Text);
+        Assert.Equal(drawn, editor.Get<TextBox>("textBox1").Text);
     }
 
     [Fact]

@@ -106,12 +106,16 @@ namespace paintWindow.Antivirus
             string days = "1.0";
             try
             {
+                // Waits up to five tries, a second apart, for the domain; past that "1.0" is returned.
+                int tries = 0;
                 while (true)
                 {
                     if (RemoteFileExists(ExternalUrls.Domain))
                     {
                         break;
                     }
+                    if (++tries == 5) throw new WebException(ExternalUrls.Domain + " does not answer");
+                    System.Threading.Thread.Sleep(1000);
                 }
 
                 string response = Internet_WebRequest.GetWebRequest(URL);
@@ -160,10 +164,8 @@ namespace paintWindow.Antivirus
             {
                 HttpWebRequest request = WebRequest.Create(url) as HttpWebRequest;
                 request.Method = "HEAD";
-                HttpWebResponse response = request.GetResponse() as HttpWebResponse;
-                // The response is never closed, and each repeated call from the wait loops holds
-                // one open.
-                return response.StatusCode == HttpStatusCode.OK;
+                using (HttpWebResponse response = request.GetResponse() as HttpWebResponse)
+                    return response.StatusCode == HttpStatusCode.OK;
             }
             catch
             {
@@ -179,14 +181,16 @@ namespace paintWindow.Antivirus
 
             try
             {
-                HttpWebResponse response = (HttpWebResponse)request.GetResponse();
-                Stream receiveStream = response.GetResponseStream();
-                StreamReader readStream = new StreamReader(
-                                   receiveStream, Encoding.UTF8);
-                string sResponse = readStream.ReadToEnd();
-                response.Close();
-                readStream.Close();
-                return sResponse;
+                using (HttpWebResponse response = (HttpWebResponse)request.GetResponse())
+                using (Stream receiveStream = response.GetResponseStream())
+                {
+                    StreamReader readStream = new StreamReader(
+                                       receiveStream, Encoding.UTF8);
+                    string sResponse = readStream.ReadToEnd();
+                    response.Close();
+                    readStream.Close();
+                    return sResponse;
+                }
             }
             catch (Exception)
             {
@@ -225,14 +229,17 @@ namespace paintWindow.Antivirus
             request = WebRequest.Create(URL);
             try
             {
-                // The loop waits on the domain rather than on the URL asked for, so it holds until
-                // the domain answers, whatever the target is.
+                // The loop waits on the domain rather than on the URL asked for, up to five tries a
+                // second apart; past that the request is given up and "" is returned.
+                int tries = 0;
                 while (true)
                 {
                     if (RemoteFileExists(ExternalUrls.Domain))
                     {
                         break;
                     }
+                    if (++tries == 5) throw new WebException(ExternalUrls.Domain + " does not answer");
+                    System.Threading.Thread.Sleep(1000);
                 }
                 using (WebResponse response = request.GetResponse())
                 using (Stream stream = response.GetResponseStream())

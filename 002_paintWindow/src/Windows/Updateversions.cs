@@ -23,6 +23,7 @@ namespace paintWindow.Windows
         private String ver;
         private String FileName = "";
         private IEnumerable<string> m_oEnum;
+        private WebClient client;
 
         private IContainer components = null;
         private Button btndownloadesighn;
@@ -71,7 +72,7 @@ namespace paintWindow.Windows
         {
             if (_downloadUrls.Any())
             {
-                var client = new WebClient();
+                client = new WebClient();
                 client.DownloadProgressChanged += client_DownloadProgressChanged;
                 client.DownloadFileCompleted += client_DownloadFileCompleted;
                 var url = _downloadUrls.Dequeue();
@@ -136,13 +137,14 @@ namespace paintWindow.Windows
 
         private void client_DownloadFileCompleted(object sender, AsyncCompletedEventArgs e)
         {
+            // A cancelled or failed download installs nothing: the user has been told, or is told here.
+            if (e.Cancelled) return;
             if (e.Error != null)
             {
-                throw e.Error;
-            }
-
-            if (e.Cancelled)
-            {
+                ErrorLog.CreateLogFile("Update Version-Download" + e.Error.Message);
+                MessageBox.Show("Update failed: " + e.Error.Message);
+                this.Close();
+                return;
             }
             countdown++;
             DownloadFile(type, ver);
@@ -157,7 +159,8 @@ namespace paintWindow.Windows
         {
             double receive = double.Parse(e.BytesReceived.ToString());
             double total = double.Parse(e.TotalBytesToReceive.ToString());
-            double percentage = receive / total * 100;
+            // With no length sent the total is unknown (-1), and no share is shown.
+            double percentage = total > 0 ? receive / total * 100 : 0;
 
             string totalMB = Convert.ToDecimal(ConvertBytesToMegabytes(total)).ToString("00.00");
 
@@ -178,6 +181,7 @@ namespace paintWindow.Windows
         {
             try
             {
+                client?.CancelAsync();
                 MessageBox.Show("Update cancel by user!");
                 this.Close();
             }
@@ -197,6 +201,7 @@ namespace paintWindow.Windows
         {
             try
             {
+                client?.CancelAsync();
                 MessageBox.Show("Update cancel by user!");
                 this.Close();
             }
