@@ -129,9 +129,11 @@ Partial Public Class FacebookRestClient
     'Whether or not the current session is an infinite session
     Public ReadOnly Property InfiniteSession() As Boolean
         Get
-            ' True when the stored expiry is exactly midnight on 1 Jan 1970. That is what the
-            ' timestamp decoder returns for an empty or unreadable expires value.
-            If m_SessionExpires = New DateTime(1970, 1, 1) Then
+            ' True when the stored expiry is exactly midnight on 1 Jan 1970, which the timestamp
+            ' decoder returns for an empty or unreadable expires value, or that midnight in UTC
+            ' shown in the local zone, which it returns for the expires of 0 an infinite session has.
+            If m_SessionExpires = New DateTime(1970, 1, 1) Or _
+               m_SessionExpires = New DateTime(1970, 1, 1).ToLocalTime() Then
                 Return True
             End If
 
@@ -1755,7 +1757,7 @@ Partial Public Class FacebookRestClient
         If Not m_LoggedIn Then Return Nothing
 
         'At most 100 recipients can be during one are function
-        If RecipientIDs.Length > 100 Then
+        If Not RecipientIDs Is Nothing AndAlso RecipientIDs.Length > 100 Then
             ' More than 100 recipients returns 0 without a request.
             Return Nothing
         End If
@@ -2343,6 +2345,8 @@ Partial Public Class FacebookRestClient
 
             'Load the resized photo into a stream
             ResizedPhoto.Save(ImageStream, ImageFormat.Jpeg)
+            G.Dispose()
+            ResizedPhoto.Dispose()
         Else
             ' Pictures within the limit keep their size and are only re-encoded as JPEG.
             OriginalPhoto.Save(ImageStream, ImageFormat.Jpeg)
@@ -3510,8 +3514,11 @@ Partial Public Class FacebookRestClient
             ResponseBytes = webClient.UploadData(URL, "POST", Req)
         Catch ex As Exception
             ' Network failures, and the non-success status codes that WebClient raises as
-            ' exceptions, come back as "" rather than as an exception.
-            Return ""
+            ' exceptions, come back as an error reply of code 1, Facebook's unknown error, with the
+            ' exception's message, so callers record and report them as any other error reply.
+            Return "<error_response xmlns=""http://api.facebook.com/1.0/""><error_code>1</error_code><error_msg>" & _
+                   ex.Message & "</error_msg><request_args list=""true""><arg><key>method</key><value>" & _
+                   MethodName & "</value></arg></request_args></error_response>"
         End Try
 
         Return System.Text.Encoding.UTF8.GetString(ResponseBytes)

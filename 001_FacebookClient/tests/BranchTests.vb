@@ -27,6 +27,36 @@ Public Class BranchTests
     End Sub
 
     <Fact>
+    Public Sub NetworkFailureIsAnError()
+        Dim Client As New FacebookRestClient(StandIn.ApiKey, StandIn.Secret) With {.UseStructuredExceptions = False}
+        Dim Proxy = WebRequest.DefaultWebProxy
+        WebRequest.DefaultWebProxy = New WebProxy("http://127.0.0.1:1")
+        Try
+            Assert.False(Client.authGetSession("Q7XK2P"))
+        Finally
+            WebRequest.DefaultWebProxy = Proxy
+        End Try
+        Assert.False(Client.LoggedIn)
+        Assert.Equal("facebook.auth.getSession", Client.LastErrorFunction)
+    End Sub
+
+    <Fact>
+    Public Sub CodeGenCodeGivesAnInfiniteSessionOutsideUTC()
+        Dim Zone = Environment.GetEnvironmentVariable("TZ")
+        Environment.SetEnvironmentVariable("TZ", "Europe/Berlin")
+        TimeZoneInfo.ClearCachedData()
+        Try
+            ' The stand-in gives the graph's session code an expires of 0.
+            Dim Client As New FacebookRestClient(StandIn.ApiKey, StandIn.Secret)
+            Assert.True(Client.authGetSession("Q7XK2P"))
+            Assert.True(Client.InfiniteSession)
+        Finally
+            Environment.SetEnvironmentVariable("TZ", Zone)
+            TimeZoneInfo.ClearCachedData()
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub GetXMLDataPastTheLastElementIsEmpty()
         Dim Client As New FacebookRestClient(StandIn.ApiKey, StandIn.Secret)
         Assert.Equal("", Client.GetXMLData("<uid>1</uid><uid>2</uid>", "uid", 3))

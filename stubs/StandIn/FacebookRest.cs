@@ -5,8 +5,9 @@
 // pairs plus the app's secret, or the session's secret once there is a session (104); the
 // session_key of every method but auth.* (102); call_id growing within a session (103); the
 // required parameters (100). Sign-in is plain: auth.getSession turns a token from auth.createToken
-// into a session for the graph's "login_uid". Answers are the XML the library reads, with empty
-// elements written <x></x>: the library's GetXMLData finds nothing of a name written <x/> anywhere.
+// into a session for the graph's "login_uid", an infinite one for a code of its "session_codes".
+// Answers are the XML the library reads, with empty elements written <x></x>: the library's
+// GetXMLData finds nothing of a name written <x/> anywhere.
 using System.Globalization;
 using System.Net;
 using System.Security.Cryptography;
@@ -196,15 +197,18 @@ sealed class FacebookRest
         return Convert.ToHexStringLower(MD5.HashData(Encoding.UTF8.GetBytes(text)));
     }
 
+    // A code that code_gen.php showed (the graph's "session_codes") takes a token's place and gives
+    // an infinite session, whose expires is 0.
     string GetSession(Call c)
     {
         var token = c.Need("auth_token");
-        if (!tokens.TryGetValue(token, out var used) || used) throw new ApiError(100, "Invalid parameter: auth_token");
+        var infinite = Ids(g["session_codes"]).Contains(token);
+        if (!infinite && (!tokens.TryGetValue(token, out var used) || used)) throw new ApiError(100, "Invalid parameter: auth_token");
         tokens[token] = true;
-        var session = new Session { Uid = S(g["login_uid"]), Secret = NewKey(), Expires = Now + 24 * 3600 };
+        var session = new Session { Uid = S(g["login_uid"]), Secret = NewKey(), Expires = infinite ? long.MaxValue : Now + 24 * 3600 };
         var key = NewKey() + "-" + session.Uid;
         sessions[key] = session;
-        return E("session_key", key) + E("uid", session.Uid) + E("expires", session.Expires) + E("secret", session.Secret);
+        return E("session_key", key) + E("uid", session.Uid) + E("expires", infinite ? 0 : session.Expires) + E("secret", session.Secret);
     }
 
     string Refresh(Call c, string cache)
