@@ -33,7 +33,7 @@ public sealed class Editor : IDisposable
 
     public readonly Form1 Form;
     public readonly List<string> Messages = new List<string>();
-    public string FileToOpen, FileToSave;
+    public string FileToOpen, FileToSave, Printer;
     public DialogResult Answer = DialogResult.Yes;
     private readonly Timer answerer = new Timer { Interval = 100 };
     private readonly HashSet<Form> answered = new HashSet<Form>();
@@ -77,6 +77,13 @@ public sealed class Editor : IDisposable
             typeof(Control).GetMethod(step.Item1, BindingFlags.Instance | BindingFlags.NonPublic)
                 .Invoke(control, new object[] { new MouseEventArgs(MouseButtons.Left, 1, step.Item2.X, step.Item2.Y, 0) });
         Application.DoEvents();
+    }
+
+    /// <summary>Presses Ctrl+Z on the window, or on the control given.</summary>
+    public void Undo(Control control = null)
+    {
+        typeof(Control).GetMethod("OnKeyDown", BindingFlags.Instance | BindingFlags.NonPublic)
+            .Invoke(control ?? Form, new object[] { new KeyEventArgs(Keys.Control | Keys.Z) });
     }
 
     public Bitmap Picture { get { return (Bitmap)Get<PictureBox>("pictureBox1").Image; } }
@@ -130,7 +137,8 @@ public sealed class Editor : IDisposable
                 (open ?? buttons.First(b => b.Text == "Save")).PerformClick();
                 continue;
             }
-            // Other dialogs (the print dialog among them) get their OK or accept button.
+            // Other dialogs (the print dialog among them, where Printer is chosen) get their OK or accept button.
+            foreach (var printers in controls.OfType<ComboBox>().Where(c => Printer != null && c.Items.Contains(Printer))) printers.SelectedItem = Printer;
             var ok = buttons.FirstOrDefault(b => b.DialogResult == DialogResult.OK) ?? dialog.AcceptButton as Button;
             if (ok != null) ok.PerformClick();
         }

@@ -39,6 +39,10 @@ public class EditorEffectTests : IClassFixture<Editor>
         editor.Click(button);
         Shows(Rgb(r1, g1, b1), Rgb(r2, g2, b2));
         Assert.Same(editor.Get<Bitmap>("newImage"), editor.Picture);
+        // The effect is made in place; Ctrl+Z puts back the picture shown and the one Save writes.
+        editor.Undo();
+        Shows(Left, Right);
+        Assert.Same(editor.Get<Bitmap>("newImage"), editor.Picture);
     }
 
     // Auto correction adds 0.1, 0.09 and 0.01 of full to red, green and blue. Its alpha offset
@@ -71,6 +75,8 @@ public class EditorEffectTests : IClassFixture<Editor>
             Near(Rgb(0, 255, 0), editor.Picture.GetPixel(p.X, p.Y));
         Near(Left, editor.Picture.GetPixel(12, 30));
         Near(Right, editor.Picture.GetPixel(67, 30));
+        editor.Undo();
+        Near(Left, editor.Picture.GetPixel(0, 0));
     }
 
     [Fact]

@@ -75,20 +75,26 @@ public class EditorFileTests : IClassFixture<Editor>, IDisposable
         }
     }
 
-    // test.sh makes CUPS's PDF printer the default; cups-pdf writes into ~/PDF of the user who prints.
+    // test.sh makes CUPS's PDF printer the default and adds a second, PDF2, which is chosen in the
+    // dialog; cups-pdf writes into ~/PDF of the user who prints.
     [Fact]
-    public void PrintMakesAPdfOnTheDefaultPrinter()
+    public void PrintMakesAPdfOnThePrinterChosenInTheDialog()
     {
+        Func<string> jobs = () => Process.Start(new ProcessStartInfo("lpstat", "-W completed -o PDF2") { RedirectStandardOutput = true, UseShellExecute = false }).StandardOutput.ReadToEnd();
+        string jobsBefore = jobs();
         string user = Environment.UserName;
         string home = File.ReadAllLines("/etc/passwd").Select(l => l.Split(':')).First(f => f[0] == user)[5];
         string folder = Path.Combine(home, "PDF");
         Func<string[]> pdfs = () => Directory.Exists(folder) ? Directory.GetFiles(folder, "*.pdf") : new string[0];
         string[] before = pdfs();
-        editor.Click("toolStripButton22");
+        editor.Printer = "PDF2";
+        try { editor.Click("toolStripButton22"); }
+        finally { editor.Printer = null; }
         var clock = Stopwatch.StartNew();
         string[] made;
         while ((made = pdfs().Except(before).ToArray()).Length == 0 && clock.Elapsed.TotalSeconds < 60) Thread.Sleep(250);
         Assert.Single(made);
         Assert.Contains("/Image", File.ReadAllText(made[0]));
+        Assert.NotEqual(jobsBefore, jobs());
     }
 }

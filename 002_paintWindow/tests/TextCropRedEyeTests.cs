@@ -1,6 +1,5 @@
 using System;
 using System.Drawing;
-using System.Reflection;
 using System.Windows.Forms;
 using Xunit;
 
@@ -48,8 +47,7 @@ public class TextCropRedEyeTests : IClassFixture<Editor>
         string drawn = editor.Get<TextBox>("textBox1").Text;
         box.Text = "Hello";
         box.Text = "Hello world";
-        typeof(Control).GetMethod("OnKeyDown", BindingFlags.Instance | BindingFlags.NonPublic)
-            .Invoke(box.TextBox, new object[] { new KeyEventArgs(Keys.Control | Keys.Z) });
+        editor.Undo(box.TextBox);
         Assert.Equal("Hello", box.Text);
         Assert.Equal(drawn, editor.Get<TextBox>("textBox1").Text);
     }
