@@ -304,7 +304,6 @@ public class OnlineStartTests
         }
     }
 
-
     [Fact]
     public void NewerVersionIsDownloadedRecordedAndBackedUp()
     {

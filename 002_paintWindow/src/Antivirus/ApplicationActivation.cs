@@ -181,9 +181,10 @@ namespace paintWindow.Antivirus
 
             try
             {
+                // Disposing the response closes its stream too, on every path.
                 using (HttpWebResponse response = (HttpWebResponse)request.GetResponse())
-                using (Stream receiveStream = response.GetResponseStream())
                 {
+                    Stream receiveStream = response.GetResponseStream();
                     StreamReader readStream = new StreamReader(
                                        receiveStream, Encoding.UTF8);
                     string sResponse = readStream.ReadToEnd();
