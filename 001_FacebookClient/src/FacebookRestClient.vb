@@ -1680,7 +1680,7 @@ Partial Public Class FacebookRestClient
         If Not m_LoggedIn Then Return Nothing
 
         Dim Response As String
-        Dim Temp3 As String = ""
+        Dim RecipientList As String = ""
 
         If Not RecipientIDs Is Nothing Then
             Dim i As Integer
@@ -1688,20 +1688,20 @@ Partial Public Class FacebookRestClient
             For i = 0 To RecipientIDs.Length - 1
                 ' Empty ids are dropped, and the rest are joined with a trailing comma that the
                 ' next step removes. "1", "" and "3" give "1,3".
-                If RecipientIDs(i) <> "" Then Temp3 = Temp3 & _
+                If RecipientIDs(i) <> "" Then RecipientList = RecipientList & _
                     RecipientIDs(i) & ","
             Next
 
             ' A list with any id holds at least the id and its comma, two characters, so this
             ' removes the final comma whenever there is an id.
-            If Len(Temp3) > 1 Then
-                Temp3 = Mid(Temp3, 1, Len(Temp3) - 1)
+            If Len(RecipientList) > 1 Then
+                RecipientList = Mid(RecipientList, 1, Len(RecipientList) - 1)
             End If
         End If
 
         'Create a new collection to hold the parameters to include in the post
         Dim Params As New NameValueCollection
-        Params.Add("to_ids", Temp3)
+        Params.Add("to_ids", RecipientList)
         Params.Add("notification", Notification)
 
         Response = callRemoteMethod("facebook.notifications.send", Params)
@@ -1720,21 +1720,21 @@ Partial Public Class FacebookRestClient
         End If
 
         'Parse the XML response into a string array of the uids that received the event
-        Dim Temp2 As String = GetXMLData(Response, "notifications_send_response") & ","
+        Dim ReceivedList As String = GetXMLData(Response, "notifications_send_response") & ","
         ' A comma is appended to the reply so the loop below also cuts out the last id. "5,6"
         ' becomes "5,6,", which yields "5" and "6" and a count of 2.
         Dim Count As Integer
-        Dim Temp4 As String
+        Dim ParsedID As String
 
         ' The array is kept longer than the number of ids, so callers must use the returned count
         ' rather than its length.
         ReDim ReceivedIDs(1)
-        Do While (InStr(Temp2, ",") <> 0) And (Temp2 <> ",")
-            Temp4 = Mid(Temp2, 1, InStr(Temp2, ",") - 1)
-            Temp2 = Mid(Temp2, InStr(Temp2, ",") + 1)
+        Do While (InStr(ReceivedList, ",") <> 0) And (ReceivedList <> ",")
+            ParsedID = Mid(ReceivedList, 1, InStr(ReceivedList, ",") - 1)
+            ReceivedList = Mid(ReceivedList, InStr(ReceivedList, ",") + 1)
             ReDim Preserve ReceivedIDs(Count + 1)
             Count = Count + 1
-            ReceivedIDs((Count - 1)) = Temp4
+            ReceivedIDs((Count - 1)) = ParsedID
         Loop
 
         Return Count
@@ -1770,25 +1770,25 @@ Partial Public Class FacebookRestClient
         End If
 
         Dim Response As String
-        Dim Temp3 As String = ""
+        Dim RecipientList As String = ""
 
         If Not RecipientIDs Is Nothing Then
             Dim i As Integer
 
             For i = 0 To RecipientIDs.Length - 1
-                If RecipientIDs(i) <> "" Then Temp3 = Temp3 & _
+                If RecipientIDs(i) <> "" Then RecipientList = RecipientList & _
                     RecipientIDs(i) & ","
             Next
 
-            If Len(Temp3) > 1 Then
-                Temp3 = Mid(Temp3, 1, Len(Temp3) - 1)
+            If Len(RecipientList) > 1 Then
+                RecipientList = Mid(RecipientList, 1, Len(RecipientList) - 1)
             End If
         End If
 
 
         'Create a new collection to hold the parameters to include in the post
         Dim Params As New NameValueCollection
-        Params.Add("recipients", Temp3)
+        Params.Add("recipients", RecipientList)
         Params.Add("Subject", Subject)
 
         ' When both bodies are given, both are sent.
@@ -1814,20 +1814,20 @@ Partial Public Class FacebookRestClient
         End If
 
         'Parse the XML response into a string array of the uids that received the event
-        Dim Temp2 As String = GetXMLData(Response, "notifications_sendEmail_response") & ","
+        Dim ReceivedList As String = GetXMLData(Response, "notifications_sendEmail_response") & ","
         ' The reply is split on commas in the same way as in notificationsSend.
         Dim Count As Integer
-        Dim Temp4 As String
+        Dim ParsedID As String
 
         ' As in notificationsSend, the array ends up longer than the number of ids, so use the
         ' returned count.
         ReDim ReceivedIDs(1)
-        Do While (InStr(Temp2, ",") <> 0) And (Temp2 <> ",")
-            Temp4 = Mid(Temp2, 1, InStr(Temp2, ",") - 1)
-            Temp2 = Mid(Temp2, InStr(Temp2, ",") + 1)
+        Do While (InStr(ReceivedList, ",") <> 0) And (ReceivedList <> ",")
+            ParsedID = Mid(ReceivedList, 1, InStr(ReceivedList, ",") - 1)
+            ReceivedList = Mid(ReceivedList, InStr(ReceivedList, ",") + 1)
             ReDim Preserve ReceivedIDs(Count + 1)
             Count = Count + 1
-            ReceivedIDs((Count - 1)) = Temp4
+            ReceivedIDs((Count - 1)) = ParsedID
         Loop
 
         Return Count
