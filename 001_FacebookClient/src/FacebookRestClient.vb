@@ -944,7 +944,7 @@ Partial Public Class FacebookRestClient
         Dim MemberCount As Integer
         Dim UserID As String
         Dim TemporaryMember As EventMembership
-        Dim TemporaryMember2 As EventMembership
+        Dim TemporaryMemberUnsure As EventMembership
         Dim TemporaryMemberDeclined As EventMembership
         Dim TemporaryMemberNotReplied As EventMembership
 
@@ -965,13 +965,13 @@ Partial Public Class FacebookRestClient
         i = 0
         UserID = GetXMLData(Unsure, "uid")
         Do Until UserID = ""
-            TemporaryMember2 = New EventMembership
-            TemporaryMember2.UserID = UserID
-            TemporaryMember2.RSVPStatus = RSVPStatus.Unsure
+            TemporaryMemberUnsure = New EventMembership
+            TemporaryMemberUnsure.UserID = UserID
+            TemporaryMemberUnsure.RSVPStatus = RSVPStatus.Unsure
             i = i + 1
             UserID = GetXMLData(Unsure, "uid", i)
             ReDim Preserve EventMembers(MemberCount)
-            EventMembers(MemberCount) = TemporaryMember2
+            EventMembers(MemberCount) = TemporaryMemberUnsure
             MemberCount = MemberCount + 1
         Loop
 
@@ -1507,7 +1507,7 @@ Partial Public Class FacebookRestClient
         Dim MemberCount As Integer
         Dim UserID As String
         Dim TemporaryMember As GroupMembership
-        Dim TemporaryMember2 As GroupMembership
+        Dim TemporaryMemberOfficer As GroupMembership
         Dim TemporaryMemberAdmin As GroupMembership
         Dim TemporaryMemberNotReplied As GroupMembership
 
@@ -1528,13 +1528,13 @@ Partial Public Class FacebookRestClient
         i = 0
         UserID = GetXMLData(Officers, "uid")
         Do Until UserID = ""
-            TemporaryMember2 = New GroupMembership
-            TemporaryMember2.UserID = UserID
-            TemporaryMember2.MembershipType = MembershipType.Officer
+            TemporaryMemberOfficer = New GroupMembership
+            TemporaryMemberOfficer.UserID = UserID
+            TemporaryMemberOfficer.MembershipType = MembershipType.Officer
             i = i + 1
             UserID = GetXMLData(Officers, "uid", i)
             ReDim Preserve GroupMembers(MemberCount)
-            GroupMembers(MemberCount) = TemporaryMember2
+            GroupMembers(MemberCount) = TemporaryMemberOfficer
             MemberCount = MemberCount + 1
         Loop
 
