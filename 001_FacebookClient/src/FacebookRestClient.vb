@@ -2030,17 +2030,17 @@ Partial Public Class FacebookRestClient
         ' subject=7)".
         fql_query = "SELECT pid, aid, owner, src, src_big, src_small, link, caption, created" & _
             " FROM photo WHERE ("
-        Dim i As Boolean
-        i = True
+        Dim FirstAlbum As Boolean
+        FirstAlbum = True
         For Each Temp In AlbumIDs
             ' Ids go into the query unquoted, so each must consist only of letters, digits, "_"
             ' and "-". Any other id ends the method with 0 before a request is made.
             If Temp IsNot Nothing AndAlso Not Regex.IsMatch(Temp, "^[0-9A-Za-z_-]+$") Then Return 0
-            If i = False Then
+            If FirstAlbum = False Then
                 fql_query = fql_query + " or "
             End If
             fql_query = fql_query + "aid=" + Temp
-            i = False
+            FirstAlbum = False
 
         Next
         fql_query = fql_query + ") "
