@@ -1614,8 +1614,7 @@ Partial Public Class FacebookRestClient
         'Parse the poke information
         Dim Pokes As String = GetXMLData(Response, "pokes")
         If Pokes <> "" Then
-            Temp = GetXMLData(Pokes, "unread")
-            Dim PokeCount As String = Temp
+            Dim PokeCount As String = GetXMLData(Pokes, "unread")
             Dim PokeTime As String = GetXMLData(Pokes, "most_recent")
 
             Statistics.UnreadPokes = PokeCount
