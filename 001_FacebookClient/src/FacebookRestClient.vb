@@ -3215,7 +3215,7 @@ Partial Public Class FacebookRestClient
             If TempString <> "" Then
                 Dim TemporarySchool As SchoolInfo
                 Dim ParsedValue As String
-                Dim ParsedValue2 As String
+                Dim ConcentrationsBlock As String
                 Dim ParsedConcentration As String
                 Dim ConcentrationIndex As Integer
 
@@ -3225,8 +3225,8 @@ Partial Public Class FacebookRestClient
                     TemporarySchool.Name = GetXMLData(ParsedValue, "name")
                     TemporarySchool.GraduationYear = GetXMLData(ParsedValue, "year")
 
-                    ParsedValue2 = GetXMLData(ParsedValue, "concentrations")
-                    ParsedConcentration = GetXMLData(ParsedValue2, "concentration")
+                    ConcentrationsBlock = GetXMLData(ParsedValue, "concentrations")
+                    ParsedConcentration = GetXMLData(ConcentrationsBlock, "concentration")
                     ConcentrationIndex = 0
 
                     Do While ParsedConcentration <> ""
@@ -3236,7 +3236,7 @@ Partial Public Class FacebookRestClient
                         TemporarySchool.Concentrations = TemporarySchool.Concentrations & _
                                                                  ParsedConcentration & ", "
                         ConcentrationIndex = ConcentrationIndex + 1
-                        ParsedConcentration = GetXMLData(ParsedValue2, "concentration", ConcentrationIndex)
+                        ParsedConcentration = GetXMLData(ConcentrationsBlock, "concentration", ConcentrationIndex)
                     Loop
 
                     If TemporarySchool.Concentrations <> "" Then
