@@ -2856,12 +2856,12 @@ Partial Public Class FacebookRestClient
         ' 00:00:01.5 UTC gives "1.5".
         Dim TempTimestamp As DateTime = Timestamp.ToUniversalTime
 
-        Dim fbResponse As TimeSpan
+        Dim TimeSinceOrigin As TimeSpan
         Dim origin As New DateTime(1970, 1, 1)
 
-        fbResponse = TempTimestamp - origin
+        TimeSinceOrigin = TempTimestamp - origin
 
-        Return fbResponse.TotalSeconds
+        Return TimeSinceOrigin.TotalSeconds
     End Function
 
     'Used to parse Facebook Response XML for data elements
