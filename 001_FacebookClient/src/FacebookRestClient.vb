@@ -2429,9 +2429,9 @@ Partial Public Class FacebookRestClient
         Try
             If UseSSL = False Then
                 ' The overloads without an SSL flag pass True, so they upload over https.
-                ResponseBytes = webClient.UploadData("http://api.facebook.com/restserver.php", "POST", PostData)
+                ResponseBytes = webClient.UploadData("http://" & ServerURL, "POST", PostData)
             Else
-                ResponseBytes = webClient.UploadData("https://api.facebook.com/restserver.php", "POST", PostData)
+                ResponseBytes = webClient.UploadData("https://" & ServerURL, "POST", PostData)
             End If
         Catch ex As Exception
             ' A network or HTTP failure returns False without recording an error, so ErrorReturned
@@ -3505,9 +3505,9 @@ Partial Public Class FacebookRestClient
         Try
             ' Every caller in this class uses the default, so these requests go over https.
             If UseSSL = False Then
-                URL = "http://api.facebook.com/restserver.php"
+                URL = "http://" & ServerURL
             Else
-                URL = "https://api.facebook.com/restserver.php"
+                URL = "https://" & ServerURL
             End If
 
             ResponseBytes = webClient.UploadData(URL, "POST", Req)
