@@ -33,7 +33,7 @@ namespace paintWindow
         private Color paintColor = Color.Black;
         private string Chatterbox, _bitmapPath;
         private double ss1;
-        private bool update, isGray, isCropButton, draw, Makeselection, IsCrop, isredEye, setinvert1, gamma1, vintage1, bluiefly1, Aqua1, sunglow1;
+        private bool update, isGray, isCropButton, draw, Makeselection, IsCrop, isredEye, isInverted, isGammaSet, isVintage, isBlueified, isAqua, isSunGlow;
         private float saturation, a, b, c, d, e, f, g, h, i;
         // Luminance weights of red, green and blue for the saturation matrix.
         private float rwgt = 0.3086f, gwgt = 0.6094f, bwgt = 0.0820f;

@@ -1171,15 +1171,15 @@ namespace paintWindow
                 {
                     // This flag makes clicks alternate. One click inverts the image, and the next
                     // only clears the flag without touching the pixels.
-                    if (setinvert1 == false)
+                    if (!isInverted)
                     {
                         this.Cursor = Cursors.WaitCursor;
                         setinvert();
                         this.Cursor = Cursors.Default;
-                        setinvert1 = true;
+                        isInverted = true;
                     }
                     else
-                        setinvert1 = false;
+                        isInverted = false;
 
 
                 }
@@ -1255,15 +1255,15 @@ namespace paintWindow
                 {
                     // This flag works like the invert flag: every other click runs SetGamma, and
                     // the click in between only resets the flag.
-                    if (gamma1 == false)
+                    if (!isGammaSet)
                     {
                         this.Cursor = Cursors.WaitCursor;
                         SetGamma(1, 1, 2);
                         this.Cursor = Cursors.Default;
-                        gamma1 = true;
+                        isGammaSet = true;
                     }
                     else
-                        gamma1 = false;
+                        isGammaSet = false;
                 }
             }
             catch
@@ -1309,15 +1309,15 @@ namespace paintWindow
                 undoList.Push((Image)pictureBox1.Image?.Clone());
                 if (newImage != null)
                 {
-                    if (vintage1 == false)
+                    if (!isVintage)
                     {
                         this.Cursor = Cursors.WaitCursor;
                         vintages();
                         this.Cursor = Cursors.Default;
-                        vintage1 = true;
+                        isVintage = true;
                     }
                     else
-                        vintage1 = false;
+                        isVintage = false;
                 }
             }
             catch
@@ -1384,15 +1384,15 @@ namespace paintWindow
                 undoList.Push((Image)pictureBox1.Image?.Clone());
                 if (newImage != null)
                 {
-                    if (bluiefly1 == false)
+                    if (!isBlueified)
                     {
                         this.Cursor = Cursors.WaitCursor;
                         SetColorblueiFilter();
                         this.Cursor = Cursors.Default;
-                        bluiefly1 = true;
+                        isBlueified = true;
                     }
                     else
-                        bluiefly1 = false;
+                        isBlueified = false;
                 }
 
 

@@ -65,17 +65,17 @@ namespace paintWindow
                 undoList.Push((Image)pictureBox1.Image?.Clone());
                 if (newImage != null)
                 {
-                    if (!Aqua1)
+                    if (!isAqua)
                     {
                         this.Cursor = Cursors.WaitCursor;
                         SetaquaContrast(125.65);
                         this.Cursor = Cursors.Default;
-                        Aqua1 = true;
+                        isAqua = true;
                     }
                     else
                     {
                         // The second click only clears the flag and leaves the image as it is.
-                        Aqua1 = false;
+                        isAqua = false;
                     }
                 }
             }
@@ -89,16 +89,16 @@ namespace paintWindow
                 undoList.Push((Image)pictureBox1.Image?.Clone());
                 if (newImage != null)
                 {
-                    if (!sunglow1)
+                    if (!isSunGlow)
                     {
                         this.Cursor = Cursors.WaitCursor;
                         setinvert();
                         this.Cursor = Cursors.Default;
-                        sunglow1 = true;
+                        isSunGlow = true;
                     }
                     else
                     {
-                        sunglow1 = false;
+                        isSunGlow = false;
                     }
                 }
             }

@@ -15,7 +15,7 @@ public class EditorEffectTests : IClassFixture<Editor>
         this.editor = editor;
         editor.Messages.Clear();
         // An effect button's second click only clears its flag, so each test starts with them cleared.
-        foreach (string flag in new[] { "isGray", "setinvert1", "gamma1", "vintage1", "bluiefly1", "Aqua1", "sunglow1" }) editor.Set(flag, false);
+        foreach (string flag in new[] { "isGray", "isInverted", "isGammaSet", "isVintage", "isBlueified", "isAqua", "isSunGlow" }) editor.Set(flag, false);
         editor.OpenPicture(Halves(Left, Right));
     }
 
