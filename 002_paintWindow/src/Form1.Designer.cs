@@ -19,7 +19,7 @@ namespace paintWindow
         private IContainer components = null;
         private Bitmap newImage, originalBitmap, previewBitmap, resultBitmap, modifiedImage, updateImage;
         private Stack<Image> undoList = new Stack<Image>();
-        private Stack<string> undoList1 = new Stack<string>();
+        private Stack<string> textUndoList = new Stack<string>();
         private GAImage GAimg;
         private ImageHelper imgHelper;
         private Size OriginalImageSize;

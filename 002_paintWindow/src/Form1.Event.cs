@@ -391,7 +391,7 @@ namespace paintWindow
         // Text undo tracking
         private void toolStripTextBox2_TextChanged(object sender, EventArgs e)
         {
-            try { undoList1.Push(toolStripTextBox2.Text); }
+            try { textUndoList.Push(toolStripTextBox2.Text); }
             catch { }
         }
 
@@ -404,8 +404,8 @@ namespace paintWindow
                     // The top is the text as it stands; the one below it is put back, and
                     // TextChanged pushes it again as the text that stands. An empty stack throws
                     // here and the catch swallows it.
-                    undoList1.Pop();
-                    toolStripTextBox2.Text = undoList1.Pop();
+                    textUndoList.Pop();
+                    toolStripTextBox2.Text = textUndoList.Pop();
                 }
             }
             catch { }
@@ -422,7 +422,7 @@ namespace paintWindow
                     Chatterbox = textBox1.Text;
                     textBox1.SelectionStart = textBox1.TextLength;
                     textBox1.ScrollToCaret();
-                    undoList1.Push(textBox1.Text);
+                    textUndoList.Push(textBox1.Text);
                     // The displayed image is copied into newImage, so later in-place effects work
                     // on this copy. A null image throws here and the change is ignored.
                     newImage = new Bitmap(pictureBox1.Image);
