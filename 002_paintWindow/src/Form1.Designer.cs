@@ -31,7 +31,7 @@ namespace paintWindow
         private Rectangle dragBox, selection;
         // The colour fields start at 0, 0, 0, 255: opaque black.
         private Color paintColor = Color.Black;
-        private string Chatterbox, _bitmapPath;
+        private string textToDraw, _bitmapPath;
         private double ss1;
         private bool update, isGray, isCropButton, draw, Makeselection, IsCrop, isredEye, isInverted, isGammaSet, isVintage, isBlueified, isAqua, isSunGlow;
         private float saturation, a, b, c, d, e, f, g, h, i;

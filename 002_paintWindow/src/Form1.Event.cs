@@ -419,7 +419,7 @@ namespace paintWindow
                 {
                     // Moving the caret to the end and scrolling keeps the newest text in view.
                     textBox1.SelectionLength = textBox1.Text.Length;
-                    Chatterbox = textBox1.Text;
+                    textToDraw = textBox1.Text;
                     textBox1.SelectionStart = textBox1.TextLength;
                     textBox1.ScrollToCaret();
                     textUndoList.Push(textBox1.Text);

@@ -29,10 +29,10 @@ namespace paintWindow
                 // reassigned.
                 if (currItem == Item.Text)
                 {
-                    // The text box is overwritten with Chatterbox before any drawing. Every
-                    // DrawString below reads the box, so the drawn text is always the Chatterbox
+                    // The text box is overwritten with textToDraw before any drawing. Every
+                    // DrawString below reads the box, so the drawn text is always the textToDraw
                     // value, never what was typed into the box since it was last set.
-                    toolStripTextBox2.Text = Chatterbox;
+                    toolStripTextBox2.Text = textToDraw;
 
                     // Style names are matched exactly and case-sensitively. A style outside these
                     // five draws no text at all, neither here nor in the shadow block below. The
