@@ -32,7 +32,7 @@ namespace paintWindow
         // The colour fields start at 0, 0, 0, 255: opaque black.
         private Color paintColor = Color.Black;
         private string textToDraw, _bitmapPath;
-        private double ss1;
+        private double installedVersion;
         private bool update, isGray, isCropButton, draw, Makeselection, IsCrop, isredEye, isInverted, isGammaSet, isVintage, isBlueified, isAqua, isSunGlow;
         private float saturation, a, b, c, d, e, f, g, h, i;
         // Luminance weights of red, green and blue for the saturation matrix.

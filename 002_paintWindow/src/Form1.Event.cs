@@ -564,32 +564,32 @@ namespace paintWindow
                 {
                     System.Data.SQLite.SQLiteDataReader reader = _SQLiteProcess.Selectsetting1();
                     // If several rows are returned, the last row's version wins.
-                    while (reader.Read()) { ss1 = Convert.ToDouble(reader["Softversion"]); }
+                    while (reader.Read()) { installedVersion = Convert.ToDouble(reader["Softversion"]); }
                     reader.Close();
 
                     string result = Internet_WebRequest.GetWebRequest(string.Format(ExternalUrls.UpdateVersion));
                     string ret = Application_Activation.ReturnResponseDays1(result)[0].ToString();
 
-                    string[] sn = null;
-                    double sn2 = 1;
+                    string[] versionParts = null;
+                    double latestVersion = 1;
                     // Expects the version as the text after the first '-' in the first
                     // comma-separated field. For example, "x-2.1,..." gives 2.1. If that part is
-                    // missing or not a number, sn2 stays 1.
-                    string[] nnn = ret.Split(',');
-                    if (nnn != null) sn = nnn[0].ToString().Split('-');
-                    if (sn != null) { if (sn.Length > 0) { try { sn2 = Convert.ToDouble(sn[1].ToString()); } catch { } } }
+                    // missing or not a number, latestVersion stays 1.
+                    string[] fields = ret.Split(',');
+                    if (fields != null) versionParts = fields[0].ToString().Split('-');
+                    if (versionParts != null) { if (versionParts.Length > 0) { try { latestVersion = Convert.ToDouble(versionParts[1].ToString()); } catch { } } }
 
                     Thread.Sleep(5000);
 
                     // With the default of 1, no update is offered when the stored version is 1 or
                     // higher.
-                    if (sn2 > ss1)
+                    if (latestVersion > installedVersion)
                     {
                         update = true;
                         DialogResult result2 = MessageBox.Show("New software update available now. Do you want to update your software with new features?", "LansaTia Image Editor", MessageBoxButtons.YesNo);
                         if (result2 == DialogResult.Yes)
                         {
-                            Windows.Updateversions oForm = new Windows.Updateversions("Software", sn2.ToString());
+                            Windows.Updateversions oForm = new Windows.Updateversions("Software", latestVersion.ToString());
                             oForm.ShowDialog();
                         }
                     }
