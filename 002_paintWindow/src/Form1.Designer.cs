@@ -34,7 +34,7 @@ namespace paintWindow
         private string textToDraw, _bitmapPath;
         private double installedVersion;
         private bool update, isGray, isCropButton, draw, Makeselection, IsCrop, isredEye, isInverted, isGammaSet, isVintage, isBlueified, isAqua, isSunGlow;
-        private float saturation, a, b, c, d, e, f, g, h, i;
+        private float saturation, redToRed, redToGreen, redToBlue, greenToRed, greenToGreen, greenToBlue, blueToRed, blueToGreen, blueToBlue;
         // Luminance weights of red, green and blue for the saturation matrix.
         private float rwgt = 0.3086f, gwgt = 0.6094f, bwgt = 0.0820f;
         private System.Windows.Forms.Timer MainFormTimerHandling;

@@ -1067,24 +1067,24 @@ namespace paintWindow
                 ImageAttributes imageAttr = new ImageAttributes();
 
                 //Calculating the saturation and diabling all the other colors
-                a = staurationLevel * rwgt + saturation;
+                redToRed = staurationLevel * rwgt + saturation;
                 // Each row is one input channel and each column one output channel. The weighted
                 // share goes to all three outputs, and saturation is added only on the diagonal
-                // (a, e, i).
-                b = staurationLevel * rwgt;
-                c = staurationLevel * rwgt;
-                d = staurationLevel * gwgt;
-                e = staurationLevel * gwgt + saturation;
-                f = staurationLevel * gwgt;
-                g = staurationLevel * bwgt;
-                h = staurationLevel * bwgt;
-                i = staurationLevel * bwgt + saturation;
+                // (redToRed, greenToGreen, blueToBlue).
+                redToGreen = staurationLevel * rwgt;
+                redToBlue = staurationLevel * rwgt;
+                greenToRed = staurationLevel * gwgt;
+                greenToGreen = staurationLevel * gwgt + saturation;
+                greenToBlue = staurationLevel * gwgt;
+                blueToRed = staurationLevel * bwgt;
+                blueToGreen = staurationLevel * bwgt;
+                blueToBlue = staurationLevel * bwgt + saturation;
 
                 //Creating the saturation matrix
                 float[][] saturationMatrix = {
-                                             new float[] {a,b,c,0,0},
-                                             new float[] {d,e,f,0,0},
-                                             new float[] {g,h,i,0,0},
+                                             new float[] {redToRed,redToGreen,redToBlue,0,0},
+                                             new float[] {greenToRed,greenToGreen,greenToBlue,0,0},
+                                             new float[] {blueToRed,blueToGreen,blueToBlue,0,0},
                                              new float[] {0,0,0,1,0},
                                              new float[] {0.01f,0.01f,0.01f,0,1} };
 
