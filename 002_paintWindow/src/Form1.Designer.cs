@@ -38,7 +38,7 @@ namespace paintWindow
         // Luminance weights of red, green and blue for the saturation matrix.
         private float rwgt = 0.3086f, gwgt = 0.6094f, bwgt = 0.0820f;
         private System.Windows.Forms.Timer MainFormTimerHandling;
-        private OpenFileDialog o;
+        private OpenFileDialog openDialog;
         private SaveFileDialog sDlg;
         private InternetConnectionAndWebRequest Internet_WebRequest = new InternetConnectionAndWebRequest();
         private ApplicationActivation Application_Activation = new ApplicationActivation();
@@ -83,7 +83,7 @@ namespace paintWindow
         private void InitializeComponent()
         {
             components = new Container();
-            o = new OpenFileDialog();
+            openDialog = new OpenFileDialog();
             sDlg = new SaveFileDialog();
             SuspendLayout();
 

@@ -62,10 +62,10 @@ namespace paintWindow
         #region OpenImage and stroe copy
         public Bitmap openImage()
         {
-            o.Filter = "Image Files(*.jpg; *.jpeg; *.gif; *.bmp)|*.jpg; *.jpeg; *.gif; *.bmp";
-            if (o.ShowDialog() == DialogResult.OK)
+            openDialog.Filter = "Image Files(*.jpg; *.jpeg; *.gif; *.bmp)|*.jpg; *.jpeg; *.gif; *.bmp";
+            if (openDialog.ShowDialog() == DialogResult.OK)
             {
-                StreamReader sr = new StreamReader(o.FileName);
+                StreamReader sr = new StreamReader(openDialog.FileName);
                 // Pictures are kept as 32-bit ARGB: libgdiplus crashes rotating a 24-bit BMP or JPEG and
                 // draws none at its own size (View > Normal).
                 using (Image opened = Image.FromStream(sr.BaseStream)) originalBitmap = new Bitmap(opened);

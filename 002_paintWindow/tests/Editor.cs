@@ -62,7 +62,7 @@ public sealed class Editor : IDisposable
     {
         // Mono's file dialogs make thumbnails of the pictures in the folder of their file name, on a
         // thread that deadlocks with an early answer; they start in a folder without pictures.
-        Get<FileDialog>("o").FileName = Get<FileDialog>("sDlg").FileName = Path.Combine(NoPictures, "picture");
+        Get<FileDialog>("openDialog").FileName = Get<FileDialog>("sDlg").FileName = Path.Combine(NoPictures, "picture");
         object control = Get<object>(name);
         if (control is ToolStripItem) ((ToolStripItem)control).PerformClick();
         else ((Button)control).PerformClick();
