@@ -594,7 +594,7 @@ namespace paintWindow
 
 
         
-        private void ApplyFilter(bool preview)// (function) to apply the selected parameters of the color modified
+        private void ApplyColorBalance(bool preview)// (function) to apply the selected parameters of the color modified
         {
             try
             {
@@ -621,7 +621,7 @@ namespace paintWindow
                 lblBlueValue.Text = trcBlue.Value.ToString();
                 lblGreenValue.Text = trcGreen.Value.ToString();
                 lblRedValue.Text = trcRed.Value.ToString();
-                ApplyFilter(true);
+                ApplyColorBalance(true);
             }
             catch
             {

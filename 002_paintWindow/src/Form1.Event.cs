@@ -109,7 +109,7 @@ namespace paintWindow
 
         #region Filter Events
 
-        private void ApplyFilter3(bool preview)
+        private void ApplyPredefinedSize(bool preview)
         {
             try
             {
@@ -166,7 +166,7 @@ namespace paintWindow
             catch { }
         }
 
-        private void ApplyFilter2(bool preview)
+        private void ApplyEdgeDetection(bool preview)
         {
             try
             {
@@ -232,7 +232,7 @@ namespace paintWindow
                 // The image is pushed before the preview replaces it, so Ctrl+Z returns to the
                 // state before this filter choice.
                 undoList.Push(pictureBox1.Image);
-                ApplyFilter2(true);
+                ApplyEdgeDetection(true);
             }
             catch { }
         }

@@ -72,7 +72,7 @@ namespace paintWindow
                 sr.Close();
                 previewBitmap = originalBitmap;
                 pictureBox1.Image = previewBitmap;
-                ApplyFilter(true);
+                ApplyColorBalance(true);
                 this.Cursor = Cursors.WaitCursor;
                 Bitmap newImage = new Bitmap(originalBitmap);
                 this.newImage = newImage;
@@ -120,7 +120,7 @@ namespace paintWindow
         {
             try
             {
-                ApplyFilter(false);
+                ApplyColorBalance(false);
                 if (newImage == null)
                 {
                     MessageBox.Show("Please select Image.");
