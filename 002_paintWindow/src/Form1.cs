@@ -23,7 +23,7 @@ namespace paintWindow
                 // All drawing goes through this Graphics straight into the bitmap. FromImage
                 // throws if newImage is null or has an indexed pixel format, and the catch below
                 // absorbs that too.
-                Graphics f = Graphics.FromImage(newImage);
+                Graphics g = Graphics.FromImage(newImage);
 
                 // For any tool other than Text, nothing is drawn and the picture box is not
                 // reassigned.
@@ -41,23 +41,23 @@ namespace paintWindow
                     {
                         // The point is the upper-left corner of the text's layout box in bitmap
                         // pixels, not the baseline.
-                        f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Regular), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
+                        g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Regular), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
                     }
                     else if (toolStripComboBox4.Text == "Bold")
                     {
-                        f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Bold), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
+                        g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Bold), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
                     }
                     else if (toolStripComboBox4.Text == "Underline")
                     {
-                        f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Underline), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
+                        g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Underline), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
                     }
                     else if (toolStripComboBox4.Text == "Strikeout")
                     {
-                        f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Strikeout), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
+                        g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Strikeout), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
                     }
                     else if (toolStripComboBox4.Text == "Italic")
                     {
-                        f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Italic), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
+                        g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Italic), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
                     }
 
                     // This block runs after the text has already been drawn once above. The grey
@@ -73,30 +73,30 @@ namespace paintWindow
                             // The shadow is offset by a fixed 5 pixels on each named axis, and y
                             // grows downward. Text at (100, 40) with SE puts the shadow at (105,
                             // 45). The offset does not scale with the font size.
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Regular), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x + 5, y + 5));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Regular), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x + 5, y + 5));
                             // Same font, colour and point as the first copy, so this lands exactly
                             // over it and covers the grey underneath.
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Regular), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Regular), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
                         }
                         else if (toolStripComboBox4.Text == "Bold")
                         {
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Bold), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x + 5, y + 5));
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Bold), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Bold), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x + 5, y + 5));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Bold), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
                         }
                         else if (toolStripComboBox4.Text == "Underline")
                         {
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Underline), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x + 5, y + 5));
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Underline), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Underline), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x + 5, y + 5));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Underline), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
                         }
                         else if (toolStripComboBox4.Text == "Strikeout")
                         {
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Strikeout), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x + 5, y + 5));
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Strikeout), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Strikeout), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x + 5, y + 5));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Strikeout), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
                         }
                         else if (toolStripComboBox4.Text == "Italic")
                         {
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Italic), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x + 5, y + 5));
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Italic), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Italic), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x + 5, y + 5));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Italic), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
                         }
                     }
                     else if (toolStripComboBox1.Text == "SW")
@@ -106,28 +106,28 @@ namespace paintWindow
                             // SW moves the shadow left and down: text at (100, 40) gives a shadow
                             // at (95, 45). Near the left or top edge the shadow point can go
                             // negative, and the part outside the bitmap is clipped away.
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Regular), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x - 5, y + 5));
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Regular), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Regular), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x - 5, y + 5));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Regular), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
                         }
                         else if (toolStripComboBox4.Text == "Bold")
                         {
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Bold), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x - 5, y + 5));
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Bold), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Bold), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x - 5, y + 5));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Bold), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
                         }
                         else if (toolStripComboBox4.Text == "Underline")
                         {
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Underline), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x - 5, y + 5));
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Underline), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Underline), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x - 5, y + 5));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Underline), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
                         }
                         else if (toolStripComboBox4.Text == "Strikeout")
                         {
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Strikeout), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x - 5, y + 5));
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Strikeout), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Strikeout), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x - 5, y + 5));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Strikeout), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
                         }
                         else if (toolStripComboBox4.Text == "Italic")
                         {
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Italic), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x - 5, y + 5));
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Italic), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Italic), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x - 5, y + 5));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Italic), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
                         }
                     }
                     else if (toolStripComboBox1.Text == "NE")
@@ -136,28 +136,28 @@ namespace paintWindow
                         {
                             // NE moves the shadow right and up, so it shows above the text: (100,
                             // 40) gives (105, 35).
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Regular), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x + 5, y - 5));
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Regular), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Regular), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x + 5, y - 5));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Regular), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
                         }
                         else if (toolStripComboBox4.Text == "Bold")
                         {
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Bold), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x + 5, y - 5));
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Bold), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Bold), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x + 5, y - 5));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Bold), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
                         }
                         else if (toolStripComboBox4.Text == "Underline")
                         {
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Underline), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x + 5, y - 5));
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Underline), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Underline), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x + 5, y - 5));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Underline), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
                         }
                         else if (toolStripComboBox4.Text == "Strikeout")
                         {
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Strikeout), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x + 5, y - 5));
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Strikeout), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Strikeout), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x + 5, y - 5));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Strikeout), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
                         }
                         else if (toolStripComboBox4.Text == "Italic")
                         {
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Italic), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x + 5, y - 5));
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Italic), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Italic), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x + 5, y - 5));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Italic), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
                         }
                     }
                     else if (toolStripComboBox1.Text == "NW")
@@ -165,28 +165,28 @@ namespace paintWindow
                         if (toolStripComboBox4.Text == "Regular")
                         {
                             // NW moves the shadow left and up: (100, 40) gives (95, 35).
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Regular), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x - 5, y - 5));
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Regular), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Regular), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x - 5, y - 5));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Regular), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
                         }
                         else if (toolStripComboBox4.Text == "Bold")
                         {
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Bold), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x - 5, y - 5));
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Bold), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Bold), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x - 5, y - 5));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Bold), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
                         }
                         else if (toolStripComboBox4.Text == "Underline")
                         {
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Underline), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x - 5, y - 5));
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Underline), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Underline), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x - 5, y - 5));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Underline), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
                         }
                         else if (toolStripComboBox4.Text == "Strikeout")
                         {
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Strikeout), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x - 5, y - 5));
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Strikeout), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Strikeout), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x - 5, y - 5));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Strikeout), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
                         }
                         else if (toolStripComboBox4.Text == "Italic")
                         {
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Italic), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x - 5, y - 5));
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Italic), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Italic), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x - 5, y - 5));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Italic), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
                         }
                     }
                     else if (toolStripComboBox1.Text == "S")
@@ -195,28 +195,28 @@ namespace paintWindow
                         {
                             // S shifts only y, so (100, 40) gives (100, 45). N, W and E below
                             // likewise move just one axis by 5.
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Regular), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x, y + 5));
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Regular), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Regular), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x, y + 5));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Regular), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
                         }
                         else if (toolStripComboBox4.Text == "Bold")
                         {
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Bold), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x, y + 5));
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Bold), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Bold), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x, y + 5));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Bold), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
                         }
                         else if (toolStripComboBox4.Text == "Underline")
                         {
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Underline), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x, y + 5));
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Underline), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Underline), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x, y + 5));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Underline), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
                         }
                         else if (toolStripComboBox4.Text == "Strikeout")
                         {
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Strikeout), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x, y + 5));
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Strikeout), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Strikeout), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x, y + 5));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Strikeout), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
                         }
                         else if (toolStripComboBox4.Text == "Italic")
                         {
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Italic), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x, y + 5));
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Italic), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Italic), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x, y + 5));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Italic), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
                         }
                     }
                     else if (toolStripComboBox1.Text == "N")
@@ -224,28 +224,28 @@ namespace paintWindow
                         if (toolStripComboBox4.Text == "Regular")
                         {
                             // N: (100, 40) gives (100, 35).
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Regular), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x, y - 5));
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Regular), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Regular), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x, y - 5));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Regular), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
                         }
                         else if (toolStripComboBox4.Text == "Bold")
                         {
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Bold), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x, y - 5));
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Bold), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Bold), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x, y - 5));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Bold), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
                         }
                         else if (toolStripComboBox4.Text == "Underline")
                         {
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Underline), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x, y - 5));
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Underline), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Underline), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x, y - 5));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Underline), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
                         }
                         else if (toolStripComboBox4.Text == "Strikeout")
                         {
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Strikeout), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x, y - 5));
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Strikeout), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Strikeout), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x, y - 5));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Strikeout), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
                         }
                         else if (toolStripComboBox4.Text == "Italic")
                         {
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Italic), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x, y - 5));
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Italic), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Italic), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x, y - 5));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Italic), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
                         }
                     }
                     else if (toolStripComboBox1.Text == "W")
@@ -253,28 +253,28 @@ namespace paintWindow
                         if (toolStripComboBox4.Text == "Regular")
                         {
                             // W: (100, 40) gives (95, 40).
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Regular), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x - 5, y));
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Regular), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Regular), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x - 5, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Regular), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
                         }
                         else if (toolStripComboBox4.Text == "Bold")
                         {
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Bold), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x - 5, y));
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Bold), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Bold), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x - 5, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Bold), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
                         }
                         else if (toolStripComboBox4.Text == "Underline")
                         {
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Underline), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x - 5, y));
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Underline), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Underline), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x - 5, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Underline), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
                         }
                         else if (toolStripComboBox4.Text == "Strikeout")
                         {
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Strikeout), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x - 5, y));
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Strikeout), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Strikeout), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x - 5, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Strikeout), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
                         }
                         else if (toolStripComboBox4.Text == "Italic")
                         {
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Italic), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x - 5, y));
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Italic), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Italic), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x - 5, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Italic), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
                         }
                     }
                     else if (toolStripComboBox1.Text == "E")
@@ -282,39 +282,39 @@ namespace paintWindow
                         if (toolStripComboBox4.Text == "Regular")
                         {
                             // E: (100, 40) gives (105, 40).
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Regular), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x + 5, y));
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Regular), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Regular), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x + 5, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Regular), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
                         }
                         else if (toolStripComboBox4.Text == "Bold")
                         {
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Bold), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x + 5, y));
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Bold), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Bold), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x + 5, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Bold), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
                         }
                         else if (toolStripComboBox4.Text == "Underline")
                         {
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Underline), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x + 5, y));
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Underline), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Underline), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x + 5, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Underline), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
                         }
                         else if (toolStripComboBox4.Text == "Strikeout")
                         {
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Strikeout), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x + 5, y));
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Strikeout), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Strikeout), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x + 5, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Strikeout), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
                         }
                         else if (toolStripComboBox4.Text == "Italic")
                         {
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Italic), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x + 5, y));
-                            f.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Italic), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Italic), new System.Drawing.SolidBrush(System.Drawing.Color.Gray), new Point(x + 5, y));
+                            g.DrawString(toolStripTextBox2.Text, new Font(toolStripComboBox2.Text, Convert.ToInt32(toolStripComboBox3.Text), System.Drawing.FontStyle.Italic), new System.Drawing.SolidBrush(paintColor), new Point(x, y));
                         }
 
                     }
-                    f.Save();
+                    g.Save();
 
                     // The drawing above changed only the bitmap in memory. Reassigning it here
                     // makes the picture box display the new text.
                     pictureBox1.Image = newImage;
                     // Disposing the Graphics releases only the drawing surface. newImage stays
                     // valid and remains the image shown by the picture box.
-                    f.Dispose();
+                    g.Dispose();
                 }
             }
             catch
