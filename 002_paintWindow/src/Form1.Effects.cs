@@ -1135,10 +1135,9 @@ namespace paintWindow
         {
             try
             {
-                // aux and bitmapO are the same object as newImage. The pixels of newImage itself
-                // are rewritten, and no copy is made.
-                Bitmap aux = (Bitmap)newImage;
-                Bitmap bitmapO = (Bitmap)newImage;
+                // bitmapO is the same object as newImage. The pixels of newImage itself are
+                // rewritten, and no copy is made.
+                Bitmap bitmapO = newImage;
                 Color p;
 
                 for (int x = 0; x < bitmapO.Width; x++)
@@ -1208,8 +1207,7 @@ namespace paintWindow
         {
             try
             {
-                Bitmap aux = (Bitmap)newImage;
-                Bitmap bitmapO = (Bitmap)newImage;
+                Bitmap bitmapO = newImage;
                 Color p;
 
                 for (int x = 0; x < bitmapO.Width; x++)
@@ -1277,8 +1275,7 @@ namespace paintWindow
         {
             try
             {
-                Bitmap aux = (Bitmap)newImage;
-                Bitmap bitmapO = (Bitmap)newImage;
+                Bitmap bitmapO = newImage;
                 Color p;
 
                 for (int x = 0; x < bitmapO.Width; x++)
@@ -1329,8 +1326,7 @@ namespace paintWindow
         {
            try
             {
-                Bitmap aux = (Bitmap)newImage;
-                Bitmap bitmapO = (Bitmap)newImage;
+                Bitmap bitmapO = newImage;
                 Color p;
 
                 for (int x = 0; x < bitmapO.Width; x++)

@@ -18,9 +18,8 @@ namespace paintWindow
         {
             try
             {
-                // Both locals refer to newImage itself rather than to a copy, so the pixels are
+                // The local refers to newImage itself rather than to a copy, so the pixels are
                 // rewritten in place and newImage keeps the result.
-                Bitmap newImage2 = newImage;
                 Bitmap bitmap = newImage;
                 if (contrast < -100) contrast = -100;
                 if (contrast > 100) contrast = 100;

@@ -637,19 +637,18 @@ namespace paintWindow
         {
             try
             {
-                Bitmap b1 = newImage;
-                Bitmap b2 = newImage;
-                for (int i = 0; i < b1.Width; i++)
+                Bitmap bitmap = newImage;
+                for (int i = 0; i < bitmap.Width; i++)
                 {
-                    for (int j = 0; j < b1.Height; j++)
+                    for (int j = 0; j < bitmap.Height; j++)
                     {
-                        Color c = b1.GetPixel(i, j);
+                        Color c = bitmap.GetPixel(i, j);
                         int temp = (c.R + c.B + c.G) / 3;
-                        b2.SetPixel(i, j, Color.FromArgb(temp, temp, temp));
+                        bitmap.SetPixel(i, j, Color.FromArgb(temp, temp, temp));
                     }
                 }
                 this.Cursor = System.Windows.Forms.Cursors.Default;
-                pictureBox1.Image = b2;
+                pictureBox1.Image = bitmap;
 
 
             }
