@@ -74,12 +74,10 @@ namespace paintWindow
                 pictureBox1.Image = previewBitmap;
                 ApplyColorBalance(true);
                 this.Cursor = Cursors.WaitCursor;
-                Bitmap newImage = new Bitmap(originalBitmap);
-                this.newImage = newImage;
-                Image undoimage = originalBitmap;
+                newImage = new Bitmap(originalBitmap);
                 this.Cursor = Cursors.Default;
                 pictureBox1.Image = newImage;
-                undoList.Push(undoimage);
+                undoList.Push(originalBitmap);
                 pictureBox1.Refresh();
                 pictureBox1.SizeMode = PictureBoxSizeMode.Zoom;
                 pictureBox1.Refresh();
@@ -99,7 +97,6 @@ namespace paintWindow
                 GreenTintScroll.Value = 0;
                 blueTintScroll.Value = 0;
                 SaturationSlider.Value = 0;
-                Bitmap previewCopy = (Bitmap)pictureBox2.Image.Clone();
                 red.Value = 0;
                 green.Value = 0;
                 blue.Value = 0;
