@@ -209,9 +209,7 @@ namespace paintWindow
                 ///this is repeated for the Original image and the Processed Image
                 System.Drawing.Image pImg = newImage;
                 System.Drawing.Graphics processedImg = null;
-                System.Drawing.Bitmap bmpDestination = new System.Drawing.Bitmap(
-                Convert.ToInt32(pImg.Width),
-                Convert.ToInt32(pImg.Height));
+                System.Drawing.Bitmap bmpDestination = new System.Drawing.Bitmap(pImg.Width, pImg.Height);
                 processedImg = System.Drawing.Graphics.FromImage(bmpDestination);
                 processedImg.DrawImage(pImg, new Rectangle(0, 0, bmpDestination.Width + 1, bmpDestination.Height + 1),
                                             0, 0, bmpDestination.Width + 1, bmpDestination.Height + 1, GraphicsUnit.Pixel, attributes);
@@ -504,7 +502,7 @@ namespace paintWindow
         public static System.Drawing.Image resizeImage(System.Drawing.Image imgToResize, Size size)
         { //function to resize the image
             // This always returns a new bitmap, and the original is left unchanged.
-            return (System.Drawing.Image)(new Bitmap(imgToResize, size));
+            return new Bitmap(imgToResize, size);
         }
         private void customWidthNumUpDown_ValueChanged(object sender, EventArgs e)//change the value on the custom width
         {
@@ -902,9 +900,7 @@ namespace paintWindow
                     attributes.SetColorMatrix(autoCorrectionColorMatrix, ColorMatrixFlag.Default, ColorAdjustType.Bitmap);
                     System.Drawing.Image pImg = newImage;
                     System.Drawing.Graphics processedImg = null;
-                    System.Drawing.Bitmap bmpDestination = new System.Drawing.Bitmap(
-                    Convert.ToInt32(pImg.Width),
-                    Convert.ToInt32(pImg.Height));
+                    System.Drawing.Bitmap bmpDestination = new System.Drawing.Bitmap(pImg.Width, pImg.Height);
                     processedImg = System.Drawing.Graphics.FromImage(bmpDestination);
                     processedImg.DrawImage(pImg, new Rectangle(0, 0, bmpDestination.Width + 1, bmpDestination.Height + 1),
                                                 0, 0, bmpDestination.Width + 1, bmpDestination.Height + 1, GraphicsUnit.Pixel, attributes);
@@ -1096,9 +1092,7 @@ namespace paintWindow
 
                 System.Drawing.Image pImg = newImage;
                 System.Drawing.Graphics processedImg = null;
-                System.Drawing.Bitmap bmpDestination = new System.Drawing.Bitmap(
-                Convert.ToInt32(pImg.Width),
-                Convert.ToInt32(pImg.Height));
+                System.Drawing.Bitmap bmpDestination = new System.Drawing.Bitmap(pImg.Width, pImg.Height);
                 processedImg = System.Drawing.Graphics.FromImage(bmpDestination);
                 // The source is always newImage, not the picture box. Each slider move therefore
                 // starts again from the committed image instead of stacking on the last preview.

@@ -345,11 +345,11 @@ namespace paintWindow
                 if (newImage != null)
                 {
                     this.Cursor = Cursors.WaitCursor;
-                    float d = (float)hueSlider.Value;
+                    float degrees = hueSlider.Value;
                     // The hue is always computed from newImage, so slider moves replace each other
                     // instead of building on each other.
-                    modifiedImage = ColorSpace.Hue(newImage, d);
-                    hueTextBox.Text = d.ToString();
+                    modifiedImage = ColorSpace.Hue(newImage, degrees);
+                    hueTextBox.Text = degrees.ToString();
                     pictureBox1.Image = modifiedImage;
                     pictureBox1.Refresh();
                     this.Cursor = Cursors.Default;
@@ -575,8 +575,8 @@ namespace paintWindow
                     // comma-separated field. For example, "x-2.1,..." gives 2.1. If that part is
                     // missing or not a number, latestVersion stays 1.
                     string[] fields = ret.Split(',');
-                    if (fields != null) versionParts = fields[0].ToString().Split('-');
-                    if (versionParts != null) { if (versionParts.Length > 0) { try { latestVersion = Convert.ToDouble(versionParts[1].ToString()); } catch { } } }
+                    if (fields != null) versionParts = fields[0].Split('-');
+                    if (versionParts != null) { if (versionParts.Length > 0) { try { latestVersion = Convert.ToDouble(versionParts[1]); } catch { } } }
 
                     Thread.Sleep(5000);
 

@@ -305,7 +305,7 @@ namespace paintWindow
                 #region Adding Fonts And Font Size
                 foreach (FontFamily family in FontFamily.Families)
                 {
-                    toolStripComboBox2.Items.Add(family.GetName(1).ToString());
+                    toolStripComboBox2.Items.Add(family.GetName(1));
                 }
 
                 try
@@ -661,8 +661,8 @@ namespace paintWindow
                 Bitmap targetBMP = new Bitmap(newWidth, newHeight, sourceBMP.PixelFormat);
 
                 // Calculate the source width and height in relation to the current zoom level.
-                double sourceWidth = (double)sourceBMP.Width / (double)newWidth;
-                double sourceHeight = (double)sourceBMP.Height / (double)newHeight;
+                double sourceWidth = (double)sourceBMP.Width / newWidth;
+                double sourceHeight = (double)sourceBMP.Height / newHeight;
 
                 double sourceX, sourceY, percentX, percentY;
                 int yLoc, xLoc, xLoc2, yLoc2;
@@ -1186,13 +1186,13 @@ namespace paintWindow
                 System.Drawing.Image img = pictureBox1.Image;
                 System.Drawing.Rectangle m = e.MarginBounds;
 
-                if ((double)img.Width / (double)img.Height > (double)m.Width / (double)m.Height)
+                if ((double)img.Width / img.Height > (double)m.Width / m.Height)
                 {
-                    m.Height = (int)((double)img.Height / (double)img.Width * m.Width);
+                    m.Height = (int)((double)img.Height / img.Width * m.Width);
                 }
                 else
                 {
-                    m.Width = (int)((double)img.Width / (double)img.Height * m.Height);
+                    m.Width = (int)((double)img.Width / img.Height * m.Height);
                 }
                 e.Graphics.DrawImage(img, m);
             }
