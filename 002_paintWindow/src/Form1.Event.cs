@@ -455,9 +455,8 @@ namespace paintWindow
                 {
                     // Releases the form's mouse capture so the system can take over the drag.
                     Form1.ReleaseCapture();
-                    // 161 is WM_NCLBUTTONDOWN and 2 is HTCAPTION, so the system treats the press
-                    // as a click on the title bar and moves the window.
-                    Form1.SendMessage(this.Handle, 161, 2, 0);
+                    // The system treats the press as a click on the title bar and moves the window.
+                    Form1.SendMessage(this.Handle, ActivationForm.WM_NCLBUTTONDOWN, ActivationForm.HT_CAPTION, 0);
                 }
             }
             catch { }
