@@ -208,12 +208,12 @@ namespace paintWindow
                 attributes.SetColorMatrix(brightnessColorMatrix, ColorMatrixFlag.Default, ColorAdjustType.Bitmap);
                 ///this is repeated for the Original image and the Processed Image
                 System.Drawing.Image pImg = newImage;
-                System.Drawing.Graphics processedImg = null;
+                System.Drawing.Graphics graphics = null;
                 System.Drawing.Bitmap bmpDestination = new System.Drawing.Bitmap(pImg.Width, pImg.Height);
-                processedImg = System.Drawing.Graphics.FromImage(bmpDestination);
-                processedImg.DrawImage(pImg, new Rectangle(0, 0, bmpDestination.Width + 1, bmpDestination.Height + 1),
+                graphics = System.Drawing.Graphics.FromImage(bmpDestination);
+                graphics.DrawImage(pImg, new Rectangle(0, 0, bmpDestination.Width + 1, bmpDestination.Height + 1),
                                             0, 0, bmpDestination.Width + 1, bmpDestination.Height + 1, GraphicsUnit.Pixel, attributes);
-                processedImg.Dispose();
+                graphics.Dispose();
                 attributes.Dispose();
                 // Then the image size is set by the size of the original image and the color adjustments are applied using the obtained matrix attributes
                 pictureBox1.Image = bmpDestination;
@@ -899,10 +899,10 @@ namespace paintWindow
                     ImageAttributes attributes = new ImageAttributes();
                     attributes.SetColorMatrix(autoCorrectionColorMatrix, ColorMatrixFlag.Default, ColorAdjustType.Bitmap);
                     System.Drawing.Image pImg = newImage;
-                    System.Drawing.Graphics processedImg = null;
+                    System.Drawing.Graphics graphics = null;
                     System.Drawing.Bitmap bmpDestination = new System.Drawing.Bitmap(pImg.Width, pImg.Height);
-                    processedImg = System.Drawing.Graphics.FromImage(bmpDestination);
-                    processedImg.DrawImage(pImg, new Rectangle(0, 0, bmpDestination.Width + 1, bmpDestination.Height + 1),
+                    graphics = System.Drawing.Graphics.FromImage(bmpDestination);
+                    graphics.DrawImage(pImg, new Rectangle(0, 0, bmpDestination.Width + 1, bmpDestination.Height + 1),
                                                 0, 0, bmpDestination.Width + 1, bmpDestination.Height + 1, GraphicsUnit.Pixel, attributes);
                     // the image as it is performed in the function of the brighness color with a different level of R,G and B
                     pictureBox1.Image = bmpDestination;
@@ -1091,12 +1091,12 @@ namespace paintWindow
                 imageAttr.SetColorMatrix(clrMatrix, ColorMatrixFlag.Default, ColorAdjustType.Bitmap);
 
                 System.Drawing.Image pImg = newImage;
-                System.Drawing.Graphics processedImg = null;
+                System.Drawing.Graphics graphics = null;
                 System.Drawing.Bitmap bmpDestination = new System.Drawing.Bitmap(pImg.Width, pImg.Height);
-                processedImg = System.Drawing.Graphics.FromImage(bmpDestination);
+                graphics = System.Drawing.Graphics.FromImage(bmpDestination);
                 // The source is always newImage, not the picture box. Each slider move therefore
                 // starts again from the committed image instead of stacking on the last preview.
-                processedImg.DrawImage(pImg, new Rectangle(0, 0, bmpDestination.Width, bmpDestination.Height),
+                graphics.DrawImage(pImg, new Rectangle(0, 0, bmpDestination.Width, bmpDestination.Height),
                                             0, 0, bmpDestination.Width, bmpDestination.Height, GraphicsUnit.Pixel, imageAttr);
                 modifiedImage = bmpDestination;
                 pictureBox1.Image = bmpDestination;
