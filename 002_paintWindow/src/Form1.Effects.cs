@@ -1316,7 +1316,7 @@ namespace paintWindow
 
             }
         }
-        public void SetColorblueiFilter()
+        public void SetColorBlueifyFilter()
         {
            try
             {
@@ -1377,7 +1377,7 @@ namespace paintWindow
                     if (!isBlueified)
                     {
                         this.Cursor = Cursors.WaitCursor;
-                        SetColorblueiFilter();
+                        SetColorBlueifyFilter();
                         this.Cursor = Cursors.Default;
                         isBlueified = true;
                     }
