@@ -652,7 +652,7 @@ namespace paintWindow
 
             catch { }
         }
-        public Bitmap Resize(int newWidth, int newHeight, Bitmap newbmp)
+        public Bitmap ResizeBitmap(int newWidth, int newHeight, Bitmap newbmp)
         {
             Bitmap bitmapimg = newbmp;
             if (newWidth != 0 && newHeight != 0)
