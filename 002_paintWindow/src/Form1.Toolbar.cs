@@ -664,7 +664,7 @@ namespace paintWindow
                 double sourceWidth = (double)sourceBMP.Width / newWidth;
                 double sourceHeight = (double)sourceBMP.Height / newHeight;
 
-                double sourceX, sourceY, percentX, percentY;
+                double percentX, percentY;
                 int yLoc, xLoc, xLoc2, yLoc2;
                 Color tempColor;
                 tempColor = new Color();
