@@ -14,11 +14,7 @@ namespace paintWindow.Windows
 {
     public class Updateversions : Form
     {
-        private BackgroundWorker bw = new BackgroundWorker();
         private Queue<string> _downloadUrls = new Queue<string>();
-        private int countdown = 1;
-        private double ss1;
-        private double ss12;
         private String type;
         private String ver;
         private String FileName = "";
@@ -146,7 +142,6 @@ namespace paintWindow.Windows
                 this.Close();
                 return;
             }
-            countdown++;
             DownloadFile(type, ver);
         }
 
