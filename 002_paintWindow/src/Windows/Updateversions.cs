@@ -18,7 +18,7 @@ namespace paintWindow.Windows
         private String type;
         private String ver;
         private String FileName = "";
-        private IEnumerable<string> m_oEnum;
+        private IEnumerable<string> updateUrls;
         private WebClient client;
 
         private IContainer components = null;
@@ -35,25 +35,25 @@ namespace paintWindow.Windows
         private Label label3;
         private Label lblbyte;
 
-        public Updateversions(String path, String version)
+        public Updateversions(String type, String version)
         {
             InitializeComponent();
-            type = path;
+            this.type = type;
             ver = version;
-            loadUrl(path);
-            downloadFile(m_oEnum, path, version);
+            loadUrl(type);
+            downloadFile(updateUrls, type, version);
         }
 
-        public void loadUrl(String path)
+        public void loadUrl(String type)
         {
-            if (path.ToLower().ToString() == "software")
-                m_oEnum = new List<string>
+            if (type.ToLower().ToString() == "software")
+                updateUrls = new List<string>
                     {
                           ExternalUrls.updateSoftUrl
                     };
         }
 
-        private void downloadFile(IEnumerable<string> urls, String path, String version)
+        private void downloadFile(IEnumerable<string> urls, String type, String version)
         {
             foreach (var url in urls)
             {
@@ -61,10 +61,10 @@ namespace paintWindow.Windows
             }
             progressBar1.Visible = true;
             lblFileName.Visible = true;
-            DownloadFile(path, version);
+            DownloadFile(type, version);
         }
 
-        private void DownloadFile(String path, String version)
+        private void DownloadFile(String type, String version)
         {
             if (_downloadUrls.Any())
             {
@@ -74,7 +74,7 @@ namespace paintWindow.Windows
                 var url = _downloadUrls.Dequeue();
                 FileName = url.Substring(url.LastIndexOf("/") + 1,
                     url.Length - url.LastIndexOf("/") - 1);
-                if (path.ToLower() == "software")
+                if (type.ToLower() == "software")
                 {
                     client.DownloadFileAsync(new Uri(url),
                         AppDomain.CurrentDomain.BaseDirectory + FileName);
@@ -86,7 +86,7 @@ namespace paintWindow.Windows
                 try
                 {
                     DataConnection d = new DataConnection();
-                    if (path.ToLower() == "software")
+                    if (type.ToLower() == "software")
                     {
                         d.UpdateQuery("update setting set Softversion='" + (version ?? "").Replace("'", "''") + "' ");
                     }
@@ -107,23 +107,23 @@ namespace paintWindow.Windows
                 }
                 MessageBox.Show("You must be restart your application to install updates.", "LansaTia Image Editor", MessageBoxButtons.OK, MessageBoxIcon.Information);
                 ApplicationRequirement.Desktop.Open(AppDomain.CurrentDomain.BaseDirectory + FileName);
-                Process[] pname = Process.GetProcessesByName("Painting.vshost.exe");
-                foreach (Process p in pname)
+                Process[] vshostExeProcesses = Process.GetProcessesByName("Painting.vshost.exe");
+                foreach (Process p in vshostExeProcesses)
                 {
                     p.Kill();
                 }
-                Process[] pname1 = Process.GetProcessesByName("Painting.vshost");
-                foreach (Process p in pname1)
+                Process[] vshostProcesses = Process.GetProcessesByName("Painting.vshost");
+                foreach (Process p in vshostProcesses)
                 {
                     p.Kill();
                 }
-                Process[] pname11 = Process.GetProcessesByName("Painting.exe");
-                foreach (Process p in pname11)
+                Process[] paintingExeProcesses = Process.GetProcessesByName("Painting.exe");
+                foreach (Process p in paintingExeProcesses)
                 {
                     p.Kill();
                 }
-                Process[] pname111 = Process.GetProcessesByName("Painting");
-                foreach (Process p in pname111)
+                Process[] paintingProcesses = Process.GetProcessesByName("Painting");
+                foreach (Process p in paintingProcesses)
                 {
                     p.Kill();
                 }
@@ -161,13 +161,13 @@ namespace paintWindow.Windows
 
 
             string receiveMB = Convert.ToDecimal(ConvertBytesToMegabytes(receive)).ToString("00.00");
-            string receicePercentage = Convert.ToDecimal(percentage).ToString("00.00");
+            string receivePercentage = Convert.ToDecimal(percentage).ToString("00.00");
 
 
 
             lblbyte.Text = "Total: " + totalMB.ToString() + " MB "
                 + " Received: " + receiveMB.ToString() + " MB "
-                + " Download: " + receicePercentage + " %";
+                + " Download: " + receivePercentage + " %";
             progressBar1.Value = int.Parse(Math.Truncate(percentage).ToString());
 
         }
