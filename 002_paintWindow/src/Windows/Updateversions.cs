@@ -46,7 +46,7 @@ namespace paintWindow.Windows
 
         public void loadUrl(String type)
         {
-            if (type.ToLower().ToString() == "software")
+            if (type.ToLower() == "software")
                 updateUrls = new List<string>
                     {
                           ExternalUrls.updateSoftUrl
@@ -72,8 +72,7 @@ namespace paintWindow.Windows
                 client.DownloadProgressChanged += client_DownloadProgressChanged;
                 client.DownloadFileCompleted += client_DownloadFileCompleted;
                 var url = _downloadUrls.Dequeue();
-                FileName = url.Substring(url.LastIndexOf("/") + 1,
-                    url.Length - url.LastIndexOf("/") - 1);
+                FileName = url.Substring(url.LastIndexOf("/") + 1);
                 if (type.ToLower() == "software")
                 {
                     client.DownloadFileAsync(new Uri(url),
@@ -152,24 +151,19 @@ namespace paintWindow.Windows
 
         private void client_DownloadProgressChanged(object sender, DownloadProgressChangedEventArgs e)
         {
-            double receive = double.Parse(e.BytesReceived.ToString());
-            double total = double.Parse(e.TotalBytesToReceive.ToString());
+            double receive = e.BytesReceived;
+            double total = e.TotalBytesToReceive;
             // With no length sent the total is unknown (-1), and no share is shown.
             double percentage = total > 0 ? receive / total * 100 : 0;
 
             string totalMB = Convert.ToDecimal(ConvertBytesToMegabytes(total)).ToString("00.00");
-
-
             string receiveMB = Convert.ToDecimal(ConvertBytesToMegabytes(receive)).ToString("00.00");
             string receivePercentage = Convert.ToDecimal(percentage).ToString("00.00");
 
-
-
-            lblbyte.Text = "Total: " + totalMB.ToString() + " MB "
-                + " Received: " + receiveMB.ToString() + " MB "
+            lblbyte.Text = "Total: " + totalMB + " MB "
+                + " Received: " + receiveMB + " MB "
                 + " Download: " + receivePercentage + " %";
-            progressBar1.Value = int.Parse(Math.Truncate(percentage).ToString());
-
+            progressBar1.Value = (int)percentage;
         }
 
         private void btndownloadesighn_Click(object sender, EventArgs e)
