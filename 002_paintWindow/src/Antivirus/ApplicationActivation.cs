@@ -103,7 +103,7 @@ namespace paintWindow.Antivirus
         //Used to Get Version From Server
         public string Getversion(string URL)
         {
-            string days = "1.0";
+            string version = "1.0";
             try
             {
                 // Waits up to five tries, a second apart, for the domain; past that "1.0" is returned.
@@ -121,13 +121,12 @@ namespace paintWindow.Antivirus
                 string response = Internet_WebRequest.GetWebRequest(URL);
                 // If the version tag is missing the list is empty, indexing throws, and "1.0" is
                 // returned.
-                days = ReturnResponseDays1(response)[0].ToString();
-
+                version = ReturnResponseDays1(response)[0].ToString();
             }
             catch (Exception)
             {
             }
-            return days;
+            return version;
         }
         //Used to return Version Number
         public ArrayList ReturnResponseDays1(string xmlResponse)
@@ -185,10 +184,8 @@ namespace paintWindow.Antivirus
                 using (HttpWebResponse response = (HttpWebResponse)request.GetResponse())
                 {
                     Stream receiveStream = response.GetResponseStream();
-                    StreamReader readStream = new StreamReader(
-                                       receiveStream, Encoding.UTF8);
+                    StreamReader readStream = new StreamReader(receiveStream, Encoding.UTF8);
                     string sResponse = readStream.ReadToEnd();
-                    response.Close();
                     readStream.Close();
                     return sResponse;
                 }
@@ -226,8 +223,7 @@ namespace paintWindow.Antivirus
         public string GetWebRequest(string URL)
         {
             string responseFromServer = "";
-            WebRequest request;
-            request = WebRequest.Create(URL);
+            WebRequest request = WebRequest.Create(URL);
             try
             {
                 // The loop waits on the domain rather than on the URL asked for, up to five tries a
