@@ -152,7 +152,7 @@ namespace paintWindow.Antivirus.Util
                 {
                     while (enumerator.MoveNext())
                     {
-                        ManagementObject account = (ManagementObject) enumerator.Current;
+                        ManagementObject account = (ManagementObject)enumerator.Current;
                         folderList.Add(account["Name"].ToString().ToLower());
                     }
                 }
@@ -172,7 +172,7 @@ namespace paintWindow.Antivirus.Util
         }
         #endregion GetSystemFolders
 
-        #region WindowsXpOrAbove
+        #region isSupported
         /// <summary>
         /// Checks supported OS
         /// </summary>
@@ -180,17 +180,16 @@ namespace paintWindow.Antivirus.Util
         public static bool isSupported()
         {
             string osName = OSInfo.Name;
-                 
-                // The value "unknown" is accepted, so an operating system that cannot be detected
-                // is treated as supported.
-                if (osName.Equals("Windows 7") || osName.Equals("Windows 8") || osName.Equals("Windows XP")||osName.Equals("unknown"))
+
+            // The value "unknown" is accepted, so an operating system that cannot be detected
+            // is treated as supported.
+            if (osName.Equals("Windows 7") || osName.Equals("Windows 8") || osName.Equals("Windows XP") || osName.Equals("unknown"))
                 return true;
             return false;
-                
         }
-        #endregion WindowsXpOrAbove
+        #endregion isSupported
 
-        #region WindowsXpOrAbove
+        #region isWindowsXP
         public static bool isWindowsXP()
         {
             string osName = OSInfo.Name;
@@ -199,7 +198,7 @@ namespace paintWindow.Antivirus.Util
                 return true;
             return false;
         }
-        #endregion WindowsXpOrAbove
+        #endregion isWindowsXP
 
         #endregion Method
     }
