@@ -648,16 +648,15 @@ namespace paintWindow
 
                 //Creation of a new image
                 Bitmap bmp = new Bitmap(width, height, PixelFormat.Format32bppArgb);
-                // The copy is taken from the same primary screen the bitmap is sized from.
-                // CopyFromScreen takes that screen's top-left corner and places it at 0, 0 in the
-                // bitmap.
-                Rectangle bounds2 = bounds;//the bounds of the primary screen
 
                 //using a bitmap we store the screen that we captured
                 Graphics g = Graphics.FromImage(bmp);
 
 
-                g.CopyFromScreen(bounds2.Left, bounds2.Top, 0, 0, bounds2.Size);
+                // The copy is taken from the same primary screen the bitmap is sized from.
+                // CopyFromScreen takes that screen's top-left corner and places it at 0, 0 in the
+                // bitmap.
+                g.CopyFromScreen(bounds.Left, bounds.Top, 0, 0, bounds.Size);
                 g.Dispose();
 
 
